@@ -169,12 +169,12 @@ nopol:
         IsDisabled = Not res
     End Function
 
-    Public Function GetProdName(ByVal vprod, ByVal fmt As Short) As String
+    Public Function GetProdName(ByVal vprod As Object, ByVal fmt As Short) As String
         Dim prod As Short, name As String
         Dim Approd
         Approd = New Object() {"KSAnew", "KSC", "", "ITC", "KHF", "KTA", "KTC", "KRA", "KRC"}
         name = ""
-        If VarType(vprod) = vbShort Then
+        If VarType(vprod) = VariantType.Short Then
             ' A Short is a 1-based index into Approd. A String must match an entry exactly.
             prod = vprod - 1
             If prod >= 0 And prod <= UBound(Approd) Then name = Approd(prod)
@@ -272,7 +272,7 @@ nopol:
         GetOptName = res
     End Function
 
-    Public Function GetProdRating(ByVal vprod, ByVal num As Short) As Short
+    Public Function GetProdRating(ByVal vprod As Object, ByVal num As Short) As Short
         Dim res As Short = 0, prodf As String
         prodf = GetProdName(vprod, 0)
 
@@ -292,7 +292,7 @@ nopol:
         GetProdRating = res
     End Function
 
-    Public Function GetProdPol(ByVal vprod, ByVal rating As Short, ByVal num As Short) As Short
+    Public Function GetProdPol(ByVal vprod As Object, ByVal rating As Short, ByVal num As Short) As Short
         Dim res As Short = 0, prodf As String
         prodf = GetProdName(vprod, 0)
         If prodf <> "" Then
@@ -307,14 +307,14 @@ nopol:
                     ' Codes 41 and 42 are checked in the config as polarity 4.
                     If i >= 40 Then i = 4
                     ' A polarity that the config does not list comes back as GRAYED.
-                    If InStr(1, GetParam("GaltaZo.CFG", prodf, "Polarity"), i) = 0 Then res = GRAYED
+                    If InStr(1, GetParam("GaltaZo.CFG", prodf, "Polarity"), CStr(i)) = 0 Then res = GRAYED
                 End If
             End If
         End If
         GetProdPol = res
     End Function
 
-    Public Function GetProdOpt(ByVal vprod, ByVal rating As Short, ByVal pol As Short, ByVal num As Short) As Short
+    Public Function GetProdOpt(ByVal vprod As Object, ByVal rating As Short, ByVal pol As Short, ByVal num As Short) As Short
         Dim res As Short = 0, prodf As String
         prodf = GetProdName(vprod, 0)
         If prodf <> "" Then
@@ -335,7 +335,7 @@ nopol:
         GetProdOpt = res
     End Function
 
-    Public Function GetProdCap(ByVal vprod, ByVal rating As Short, ByVal cap As String) As Short
+    Public Function GetProdCap(ByVal vprod As Object, ByVal rating As Short, ByVal cap As String) As Short
         Dim res As Short = 0, prodf As String, i As Short
         prodf = GetProdName(vprod, 0)
         If prodf <> "" Then
@@ -363,10 +363,10 @@ nopol:
 
 
 #Region " Run properties access "
-    Public Function SetProp(ByVal name As String, ByVal prop As String, ByVal val) As Boolean
+    Public Function SetProp(ByVal name As String, ByVal prop As String, ByVal val As Object) As Boolean
         SetProp = SetProp("RunProp", name, prop, val)
     End Function
-    Public Function SetProp(ByVal group As String, ByVal name As String, ByVal prop As String, ByVal val) As Boolean
+    Public Function SetProp(ByVal group As String, ByVal name As String, ByVal prop As String, ByVal val As Object) As Boolean
 Retry:
         ' Passing Nothing deletes the property. A Ninv of 0 is deleted as well, because GetProp
         ' gives 0 when it is absent.
@@ -408,10 +408,10 @@ Retry:
 Fin:
         SetProp = res
     End Function
-    Public Function GetProp(ByVal name As String, ByVal prop As String, ByRef val) As Boolean
+    Public Function GetProp(ByVal name As String, ByVal prop As String, ByRef val As Object) As Boolean
         GetProp = GetProp("RunProp", name, prop, val)
     End Function
-    Public Function GetProp(ByVal group As String, ByVal name As String, ByVal prop As String, ByRef val) As Boolean
+    Public Function GetProp(ByVal group As String, ByVal name As String, ByVal prop As String, ByRef val As Object) As Boolean
         Dim res As Boolean = False, xrec
         If GetXRecord(group, name, xrec) = 0 Then
             For i As Short = UBound(xrec) - 1 To 1 Step -2

@@ -975,7 +975,7 @@ End Sub
                 n = 2351
             End If
 
-            MsgBox(GetMsg(n), MsgBoxStyle.Exclamation + MsgBoxStyle.OK, "GaltaZo")
+            MsgBox(GetMsg(n), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "GaltaZo")
         Else
             DlgVar = New Object() {n, 210S, framew, 0, 209S, filename, 0, 223S, config, 0}
             DlgRet = 1

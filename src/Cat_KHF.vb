@@ -1,0 +1,2 @@
+Module Cat_KHF
+End Module
