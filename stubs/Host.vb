@@ -10,9 +10,12 @@ Public Module Host
         Environment.ExitCode = Run(args(0), Console.In, Console.Out)
     End Sub
 
-    Public Function Run(pluginPath As String, input As IO.TextReader, output As IO.TextWriter) As Integer
+    ''' <summary>
+    ''' Runs the typed lines on a new drawing, or on the given application's drawing as it is.
+    ''' </summary>
+    Public Function Run(pluginPath As String, input As IO.TextReader, output As IO.TextWriter, Optional app As AcadApplication = Nothing) As Integer
         Inp = input : Outp = output
-        Dim app As New AcadApplication
+        If app Is Nothing Then app = New AcadApplication
         Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication = app
         Dim exts As New List(Of IExtensionApplication), insts As New Dictionary(Of Type, Object)
         Dim cmds As New Dictionary(Of String, MethodInfo)
