@@ -103,13 +103,18 @@ Module Catalog
     End Function
 
     ''' <summary>
-    ''' The dimension text: __StdDims of the finished reference, then __FinishDim. The flag is
-    ''' not used. KVar and KVar2 come back unchanged.
+    ''' The dimension text: __StdDims of the finished reference, or else the legs 200 to 202 as
+    ''' a=, b= and c=, then __FinishDim. The flag is not used. KVar and KVar2 come back unchanged.
     ''' </summary>
     Public Function GetDim(ByVal params As Object, ByVal flag As Boolean) As String
-        Dim k1 As Object = KVar, k2 As Object = KVar2
+        Dim k1 As Object = KVar, k2 As Object = KVar2, v As Object = Nothing, x As Object = Nothing
         KVar = GetRef(params)
         Execute("__StdDims")
+        If KVar = "" Then
+            For i As Short = 0 To 2
+                If FindParam(200 + i, params, v, x) Then KVar &= IIf(KVar = "", "", ",") & Chr(97 + i) & "=" & v
+            Next
+        End If
         KVar2 = params
         Execute("__FinishDim")
         GetDim = KVar

@@ -106,6 +106,7 @@ Public Class Start
         DlgRet = 3
         AddHandler dlg.Load, Sub() If DlgRet = 2 Then dlg.Close()
         dlg.ShowDialog()
+        dlg.Dispose()
         ShowDlg = DlgRet
     End Function
 
