@@ -67,6 +67,25 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Function
     End Module
 
+    ' The list, count, items by index or name and enumeration that the collections share.
+    Public MustInherit Class AcadCollection(Of T)
+        Implements IEnumerable
+        Friend L As New List(Of T)
+        Public ReadOnly Property Count As Integer
+            Get
+                Return L.Count
+            End Get
+        End Property
+        Default Public ReadOnly Property Item(index As Object) As T
+            Get
+                Return Pick(L, index)
+            End Get
+        End Property
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return L.ToList().GetEnumerator()
+        End Function
+    End Class
+
     Public Class AcadLayer
         Public ReadOnly Property Name As String
         Friend Sub New(n As String)
@@ -75,23 +94,9 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadLayers
-        Implements IEnumerable
-        Friend L As New List(Of AcadLayer)
+        Inherits AcadCollection(Of AcadLayer)
         Public Function Add(name As String) As AcadLayer
             Return GetOrAdd(L, name, Function() New AcadLayer(name))
-        End Function
-        Default Public ReadOnly Property Item(name As Object) As AcadLayer
-            Get
-                Return Pick(L, name)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
         End Function
     End Class
 
@@ -135,8 +140,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadBlock
-        Implements IEnumerable
-        Friend L As New List(Of AcadEntity)
+        Inherits AcadCollection(Of AcadEntity)
         Friend Doc As AcadDocument
         Friend Origin As Double()
         Public ReadOnly Property Name As String
@@ -147,19 +151,6 @@ Namespace Autodesk.AutoCAD.Interop.Common
             e.Owner = Me : e.Doc = Doc : e.H = Doc.NewHandle()
             L.Add(e)
             Return e
-        End Function
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(i As Integer) As AcadEntity
-            Get
-                Return L(i)
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.ToList().GetEnumerator()
         End Function
         ' origin is the centre of the box.
         Public Function AddBox(origin As Object, length As Double, width As Double, height As Double) As Acad3DSolid
@@ -192,24 +183,10 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadBlocks
-        Implements IEnumerable
-        Friend L As New List(Of AcadBlock)
+        Inherits AcadCollection(Of AcadBlock)
         Friend Doc As AcadDocument
         Public Function Add(insertionPoint As Object, name As String) As AcadBlock
             Return GetOrAdd(L, name, Function() New AcadBlock(Doc, name, P3(insertionPoint)))
-        End Function
-        Default Public ReadOnly Property Item(name As Object) As AcadBlock
-            Get
-                Return Pick(L, name)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
         End Function
     End Class
 
@@ -404,25 +381,14 @@ Namespace Autodesk.AutoCAD.Interop.Common
     End Class
 
     Public Class AcadDictionary
-        Implements IEnumerable
-        Friend L As New List(Of AcadXRecord)
+        Inherits AcadCollection(Of AcadXRecord)
         Public ReadOnly Property Name As String
         Friend Sub New(n As String)
             Name = n
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
         Public Function AddXRecord(keyword As String) As AcadXRecord
             Return GetOrAdd(L, keyword, Function() New AcadXRecord With {.N = keyword})
         End Function
-        Default Public ReadOnly Property Item(keyword As String) As Object
-            Get
-                Return Pick(L, keyword)
-            End Get
-        End Property
         Public Sub Remove(keyword As String)
             L.Remove(Pick(L, keyword))
         End Sub
@@ -434,29 +400,12 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Public Function GetName(obj As Object) As String
             Return L(L.IndexOf(obj)).Name
         End Function
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.ToList().GetEnumerator()
-        End Function
     End Class
 
     Public Class AcadDictionaries
-        Implements IEnumerable
-        Friend L As New List(Of AcadDictionary)
+        Inherits AcadCollection(Of AcadDictionary)
         Public Function Add(name As String) As AcadDictionary
             Return GetOrAdd(L, name, Function() New AcadDictionary(name))
-        End Function
-        Default Public ReadOnly Property Item(name As Object) As AcadDictionary
-            Get
-                Return Pick(L, name)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
         End Function
     End Class
 

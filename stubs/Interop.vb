@@ -76,26 +76,12 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadSelectionSet
-        Implements IEnumerable
-        Friend L As New List(Of Object)
+        Inherits AcadCollection(Of Object)
         Friend Sets As AcadSelectionSets
         Public ReadOnly Property Name As String
         Friend Sub New(n As String, s As AcadSelectionSets)
             Name = n : Sets = s
         End Sub
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Default Public ReadOnly Property Item(i As Integer) As Object
-            Get
-                Return L(i)
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
-        End Function
         Public Sub AddItems(items As Object)
             For Each o In items
                 If Not L.Contains(o) Then L.Add(o)
@@ -110,26 +96,12 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadSelectionSets
-        Implements IEnumerable
-        Friend L As New List(Of AcadSelectionSet)
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.ToList().GetEnumerator()
-        End Function
+        Inherits AcadCollection(Of AcadSelectionSet)
         Public Function Add(name As String) As AcadSelectionSet
             If IndexOf(L, name) >= 0 Then Throw New ArgumentException("Duplicate record name: " & name)
             L.Add(New AcadSelectionSet(name, Me))
             Return L(L.Count - 1)
         End Function
-        Default Public ReadOnly Property Item(index As Object) As AcadSelectionSet
-            Get
-                Return Pick(L, index)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
     End Class
 
     Public Class AcadPopupMenuItem
@@ -146,43 +118,15 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadPopupMenu
-        Implements IEnumerable
-        Friend L As New List(Of AcadPopupMenuItem)
+        Inherits AcadCollection(Of AcadPopupMenuItem)
         Public ReadOnly Property Name As String
         Friend Sub New(n As String)
             Name = n
         End Sub
-        Default Public ReadOnly Property Item(i As Object) As AcadPopupMenuItem
-            Get
-                Return L(CInt(i))
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
-        End Function
     End Class
 
     Public Class AcadPopupMenus
-        Implements IEnumerable
-        Friend L As New List(Of AcadPopupMenu)
-        Default Public ReadOnly Property Item(index As Object) As AcadPopupMenu
-            Get
-                Return Pick(L, index)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
-        End Function
+        Inherits AcadCollection(Of AcadPopupMenu)
     End Class
 
     Public Class AcadToolbarItem
@@ -204,40 +148,12 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadToolbar
-        Implements IEnumerable
-        Friend L As New List(Of AcadToolbarItem)
+        Inherits AcadCollection(Of AcadToolbarItem)
         Public Property Name As String
-        Default Public ReadOnly Property Item(i As Object) As AcadToolbarItem
-            Get
-                Return L(CInt(i))
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
-        End Function
     End Class
 
     Public Class AcadToolbars
-        Implements IEnumerable
-        Friend L As New List(Of AcadToolbar)
-        Default Public ReadOnly Property Item(index As Object) As AcadToolbar
-            Get
-                Return Pick(L, index)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
-        End Function
+        Inherits AcadCollection(Of AcadToolbar)
     End Class
 
     Public Class AcadMenuGroup
@@ -247,8 +163,7 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadMenuGroups
-        Implements IEnumerable
-        Friend L As New List(Of AcadMenuGroup)
+        Inherits AcadCollection(Of AcadMenuGroup)
         ' Reads the plain menu file: ***MENUGROUP=, ***POPUP=, ***TOOLBAR= sections of tag|label|macro[|bitmap] lines.
         Public Function Load(menuFileName As String) As AcadMenuGroup
             Dim g As New AcadMenuGroup, pm As AcadPopupMenu = Nothing, tb As AcadToolbar = Nothing
@@ -271,19 +186,6 @@ Namespace Autodesk.AutoCAD.Interop
             Next
             L.Add(g)
             Return g
-        End Function
-        Default Public ReadOnly Property Item(index As Object) As AcadMenuGroup
-            Get
-                Return Pick(L, index)
-            End Get
-        End Property
-        Public ReadOnly Property Count As Integer
-            Get
-                Return L.Count
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return L.GetEnumerator()
         End Function
     End Class
 
