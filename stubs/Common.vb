@@ -289,7 +289,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Public Property Rotation As Double
             Get
                 Dim a = Math.Atan2(T(1, 0), T(0, 0))
-                Return If(a < 0, a + 2 * Math.PI, a)
+                Return If(Math.Round(a, 9) < 0, a + 2 * Math.PI, a)
             End Get
             Set(v As Double)
                 Dim p = Col(T, 3)
