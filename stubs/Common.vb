@@ -103,15 +103,9 @@ Namespace Autodesk.AutoCAD.Interop.Common
     Public MustInherit Class AcadEntity
         Friend Owner As AcadBlock
         Friend Doc As AcadDocument
-        Friend H As String
         Public Property Layer As String = "0"
         Public Property Color As Integer = 256
         Public MustOverride ReadOnly Property ObjectName As String
-        Public ReadOnly Property Handle As String
-            Get
-                Return H
-            End Get
-        End Property
         Friend MustOverride Sub Xf(m As Double(,))
         ' The entity's defining points, mapped by m.
         Friend MustOverride Function Pts(m As Double(,)) As List(Of Double())
@@ -134,9 +128,6 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Public Sub Delete()
             Owner.L.Remove(Me)
         End Sub
-        Public Function Copy() As AcadEntity
-            Return Owner.Append(Clone())
-        End Function
     End Class
 
     Public Class AcadBlock
@@ -148,7 +139,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
             Doc = d : Name = n : Origin = o
         End Sub
         Friend Function Append(Of T As AcadEntity)(e As T) As T
-            e.Owner = Me : e.Doc = Doc : e.H = Doc.NewHandle()
+            e.Owner = Me : e.Doc = Doc
             L.Add(e)
             Return e
         End Function
@@ -166,12 +157,12 @@ Namespace Autodesk.AutoCAD.Interop.Common
             Dim tt = r.Full()
             For Each e In def.L
                 Dim a = TryCast(e, AcadAttribute)
-                If a IsNot Nothing Then r.Attrs.Add(New AcadAttributeReference With {.TagString = a.TagString, .TextString = a.TextString, .Ins = Ap(tt, a.Ins), .Doc = Doc, .H = Doc.NewHandle()})
+                If a IsNot Nothing Then r.Attrs.Add(New AcadAttributeReference With {.TagString = a.TagString, .TextString = a.TextString, .Ins = Ap(tt, a.Ins), .Doc = Doc})
             Next
             Return r
         End Function
         Public Function AddAttribute(height As Double, mode As Integer, prompt As String, insertionPoint As Object, tag As String, value As String) As AcadAttribute
-            Return Append(New AcadAttribute With {.PromptString = prompt, .Ins = P3(insertionPoint), .TagString = tag, .TextString = value})
+            Return Append(New AcadAttribute With {.Ins = P3(insertionPoint), .TagString = tag, .TextString = value})
         End Function
     End Class
 
@@ -229,15 +220,11 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Friend Ins As Double()
         Public Property TagString As String
         Public Property TextString As String
-        Public Property PromptString As String
         Public Overrides ReadOnly Property ObjectName As String = "AcDbAttributeDefinition"
-        Public Property InsertionPoint As Object
+        Public ReadOnly Property InsertionPoint As Object
             Get
                 Return Ins.Clone()
             End Get
-            Set(v As Object)
-                Ins = P3(v)
-            End Set
         End Property
         Friend Overrides Sub Xf(m As Double(,))
             Ins = Ap(m, Ins)
@@ -276,25 +263,16 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Friend Function Full() As Double(,)
             Return Mul(T, Tr(Doc.Blocks.Item(BName).Origin, -1))
         End Function
-        Public Property InsertionPoint As Object
+        Public ReadOnly Property InsertionPoint As Object
             Get
                 Return Col(T, 3)
             End Get
-            Set(v As Object)
-                Dim p = P3(v)
-                For i = 0 To 2 : p(i) -= T(i, 3) : Next
-                Xf(Tr(p))
-            End Set
         End Property
-        Public Property Rotation As Double
+        Public ReadOnly Property Rotation As Double
             Get
                 Dim a = Math.Atan2(T(1, 0), T(0, 0))
                 Return If(Math.Round(a, 9) < 0, a + 2 * Math.PI, a)
             End Get
-            Set(v As Double)
-                Dim p = Col(T, 3)
-                Xf(Mul(Tr(p), Mul(Rz(v - Rotation), Tr(p, -1))))
-            End Set
         End Property
         Public ReadOnly Property XScaleFactor As Double
             Get
@@ -315,11 +293,6 @@ Namespace Autodesk.AutoCAD.Interop.Common
             Get
                 Dim z = Col(T, 2), n = Len3(z)
                 Return New Double() {z(0) / n, z(1) / n, z(2) / n}
-            End Get
-        End Property
-        Public ReadOnly Property HasAttributes As Boolean
-            Get
-                Return Attrs.Count > 0
             End Get
         End Property
         Public Function GetAttributes() As Object
@@ -350,11 +323,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Friend Overrides Function Clone() As AcadEntity
             Dim b = CType(MyBase.Clone(), AcadBlockReference)
             b.T = CType(T.Clone(), Double(,))
-            b.Attrs = Attrs.Select(Function(a)
-                                       Dim c = CType(a.Clone(), AcadAttributeReference)
-                                       c.H = Doc.NewHandle()
-                                       Return c
-                                   End Function).ToList()
+            b.Attrs = Attrs.Select(Function(a) CType(a.Clone(), AcadAttributeReference)).ToList()
             Return b
         End Function
     End Class
@@ -397,9 +366,6 @@ Namespace Autodesk.AutoCAD.Interop.Common
             If i >= 0 AndAlso L(i) IsNot r Then Throw New ArgumentException("Duplicate key: " & newName)
             r.N = newName
         End Sub
-        Public Function GetName(obj As Object) As String
-            Return L(L.IndexOf(obj)).Name
-        End Function
     End Class
 
     Public Class AcadDictionaries

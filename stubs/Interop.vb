@@ -43,7 +43,6 @@ Namespace Autodesk.AutoCAD.Interop
     End Class
 
     Public Class AcadDocument
-        Private LastHandle As Integer = &H1F
         Public ReadOnly Property Layers As New AcadLayers
         Public ReadOnly Property Blocks As New AcadBlocks
         Public ReadOnly Property ModelSpace As AcadModelSpace
@@ -56,10 +55,6 @@ Namespace Autodesk.AutoCAD.Interop
             ModelSpace = New AcadModelSpace(Me)
             Blocks.L.Add(ModelSpace)
         End Sub
-        Friend Function NewHandle() As String
-            LastHandle += 1
-            Return Hex(LastHandle)
-        End Function
     End Class
 
     Public Class AcadUtility
@@ -86,9 +81,6 @@ Namespace Autodesk.AutoCAD.Interop
             For Each o In items
                 If Not L.Contains(o) Then L.Add(o)
             Next
-        End Sub
-        Public Sub Clear()
-            L.Clear()
         End Sub
         Public Sub Delete()
             Sets.L.Remove(Me)
