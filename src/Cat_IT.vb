@@ -83,8 +83,6 @@ Module Cat_IT
         'oY entre-X dentro do rele' para entrada horizontal:
         Modif(512S, -1S, 0)
 
-        Modif(4992S, -1S, 0)
-
     End Sub
 
     '=====================================================================================

@@ -1963,7 +1963,7 @@ Module Cat_KR
                         sSup = "S" & Format(sLg, "0000") & caract & "S" & Format(Lc / 2 + 30, "0000") & sEnd
                     Else
                         sSup = "S" & Format(sLg, "0000") & caract & "S" & Format(Lc / 2 + 70, "0000") & sEnd &
-                            "S" & Format(sLg, "0000") & caract & "S" & Format(sHM - 250, "0000")
+                            "S" & Format(sLg, "0000") & caract & "S" & Format(sHM - 250, "0000") & sEnd
                     End If
                 End If
                 If Vh >= 10 Then
@@ -2144,7 +2144,7 @@ Module Cat_KR
                 If Ha > 400 Then
                     sSup = sSup & "S" & Format(sLg, "0000")
                     If Vz < 10 Then
-                        sSup = sSup & caract & "S" & Format(sHM, "000")
+                        sSup = sSup & caract & "S" & Format(sHM, "0000")
                         sDir = caract2
                     Else
                         sDir = caract

@@ -989,7 +989,7 @@ Module Cat_KS
                             ' J1 ends up on the last digit of the Xa value. This relies on that
                             ' value being written exactly as its plain integer text, since its
                             ' length is taken from the re-formatted j4.
-                            J1 += 3 + Sz.Length
+                            J1 += 2 + Sz.Length
                             Sz = j3 - j4
                             Lb = Left(Lb, J1) & ",Y" & Chr(97 + J2) & "=" & Sz & Mid(Lb, J1 + 1)
                         End If

@@ -791,7 +791,7 @@ Module Cat_KT
                         End If
                     Else
                         ' Same narrowing rule, e.g. 2200 ends as "2C" and 1200 as "1A".
-                        If value < 4000 Then ref_type = "3F"
+                        If value <= 4000 Then ref_type = "3F"
                         If value <= 3500 Then ref_type = "3E"
                         If value <= 3000 Then ref_type = "3D"
                         If value <= 2500 Then ref_type = "2C"
@@ -972,7 +972,7 @@ Module Cat_KT
                 a = e - 1
                 Do While a >= 0
                     ' OrElse keeps Mid from being called with position 0.
-                    If a = 0 OrElse Mid(dimensions, a, 1) = "," Or Mid(dimensions, a, 1) = " " Then Exit Do
+                    If a = 0 OrElse Mid(dimensions, a, 1) = "," OrElse Mid(dimensions, a, 1) = " " Then Exit Do
                     a = a - 1
                 Loop
                 i = e + 1

@@ -104,6 +104,16 @@ Public Class CatalogTests
         Assert.Contains("LbPlates: Label ""Plates 1 of 5""", d(8))
         Assert.Contains("CbProp4: ComboBox ""1"" enabled visible index=0 items: ""1"" ""2""" & vbLf, d(8))
         Assert.Contains("CbProp5: ComboBox ""0"" enabled visible index=0 items: ""0"" ""1"" ""2"" ""3""" & vbLf, d(8))
+        ' Front breaker, top sockets, then a bottom frame hides top: front comes back with its breaker.
+        ' A cut-out width past what a Short holds is taken and leaves the plate uncounted.
+        Dim out As String = More("MODTAPOFF", "CbProp13=#1", "CbProp4=#2", "CbProp13=#0", "CbProp4=#1", "CbProp1=#1", "?",
+                                 "CbProp3=#1", "CbProp13=#1", "CbProp4=#4", "EdtProp5=40000", "EdtProp6=50", "?", "BtnCancel").Replace(vbCr, "")
+        d = Split(out, "DIALOG")
+        Assert.Contains("CbProp13: ComboBox ""Front""", d(1))
+        Assert.Contains("CbProp4: ComboBox ""Breaker""", d(1))
+        Assert.Contains("EdtProp5: TextBox ""40000""", d(2))
+        Assert.Contains("LbPlates: Label ""Plates 1 of 5""", d(2))
+        Assert.DoesNotContain("Error", out)
     End Sub
 
     <Fact>
@@ -133,6 +143,10 @@ Public Class CatalogTests
         Assert.Equal("0,0,0,0,0,0,400,400,0", Col(KVar, 4, 9))
         Assert.Equal("1,1,4096,4096,1,1,4096,4096,4096", Col(KVar, 8, 9))
         Current("ITC", 250, 4, 2)
+        KVar = CurrentRun(2) : KVar2 = CurrentRun(3)
+        Execute("_Alims")
+        Assert.Equal("2049,2050,4993,4994,5025,5026,-1,-1,3596,3595", Col(KVar, 1, 12))
+        Current("ITC", 630, 5, 2)
         KVar = CurrentRun(2) : KVar2 = CurrentRun(3)
         Execute("_Alims")
         Assert.Equal("2049,2050,-1,-1,5025,5026,-1,-1,3596,3595", Col(KVar, 1, 12))
@@ -185,6 +199,10 @@ Public Class CatalogTests
         Dim st As Object = New Object() {6243S, 200S, 3000S, 0}
         Assert.Equal("KSA400ED4306", GetRef(st))
         Assert.Equal("A=3000", GetDim(st, False))
+        ' A tap-off position 7= gets the rest of the length as Ya= right after it.
+        KVar = "a=3000,7=1200,b=500" : KVar2 = st
+        Execute("__FinishDim")
+        Assert.Equal("A=3000,Xa=1200,Ya=1800,B=500", KVar)
         Assert.Equal("KSB160SDF4", GetRef(New Object() {16204S, 210S, "KSB160SDF4", 0, 209S, "KSB_11_160sdf4", 0}))
         Assert.Equal("KSA400ZJ4", GetRef(New Object() {&H5201S, 210S, "KSA?!ZJ4", 0}))
         ' &H987 has a row of its own, listed after the one of &H980.
@@ -198,6 +216,8 @@ Public Class CatalogTests
         Dim st As Object = New Object() {6179S, 200S, 4000S, 0}
         Assert.Equal("KTA2500ED7403G", GetRef(st))
         Assert.Equal("l=4000", GetDim(st, False))
+        ' With 208, a length up to 4000 takes the widest letter code.
+        Assert.Equal("KTA2500ET73FG", GetRef(New Object() {5639S, 200S, 4000S, 0, 208S, 1S, 0}))
         Assert.Equal("KTB0630SE4LG", GetRef(New Object() {17452S, 210S, "KTB0630SE4L(G)", 0, 209S, "KT_20_630se4L", 0}))
         Assert.Equal("KTA2500YA7G", GetRef(New Object() {&H5201S, 210S, "KT???YA4_g", 0}))
     End Sub
@@ -210,6 +230,19 @@ Public Class CatalogTests
         Assert.Equal("l=3000", GetDim(st, False))
         Assert.Equal("ITSM000E42EB1E", GetRef(New Object() {18468S, 210S, "ITSM000E42EB1E", 0, 209S, "IT_t63", 0}))
         Assert.Equal("ITSC250GS42JKE", GetRef(New Object() {20993S, 210S, "ITSC???S??JKE", 0}))
+    End Sub
+
+    <Fact>
+    Public Sub KrSupportTokensHaveFourDigitsAndEachEndsInItsDirectionFlags()
+        Current("KRA", 2500, 5, 1)
+        ' CP level across, sloping down, Ha = 600 - 50 - 50 above 400.
+        KVar = New Object() {"KRA2500CP530", 800S, "R", 600S, "U", 500S, 100S, 100S, -10S, 0S, 0S, 0S, Nothing}
+        Execute("__Supports")
+        Assert.Equal("S0800R+udL S0800RS0600^UDLR", KVar)
+        ' LC sloping up with Ha = 1200 - 50 of 800 or more.
+        KVar = New Object() {"KRA2500LC530", 1000S, "R", 1200S, "U", 0S, 0S, 100S, 10S, 0S, 0S, 0S, Nothing}
+        Execute("__Supports")
+        Assert.Equal("S1000RS0120+UDLRS1000RS0950+UDLR", KVar)
     End Sub
 
     <Fact>
