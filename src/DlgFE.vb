@@ -110,7 +110,7 @@ Friend Class DlgFE
 
         N = CbBuildingType.SelectedIndex
         ' An item with no matching stored code gives an empty type and keeps OK disabled.
-        If N >= 0 And N < 50 Then val = types(N) Else val = ""
+        If N >= 0 And N < 50 Then val = types(N) & "" Else val = ""
         If (val.Length = 0) Then enable = False
         If (bSave) Then SetProp("Global", "FEprop", "BuildingType", val)
 

@@ -149,7 +149,7 @@ Friend Class DlgNewRun
                 ' For KT products the box shows KT_ED_STEP (checked when it is 2) and is locked.
                 ' It stays visible only when checked.
                 If strProd.StartsWith("KT") Then
-                    If GetProp(v1(0), "KT_ED_STEP", v2) Then ChkPlus.Checked = (v2 = 2)
+                    If GetProp(IIf(bIsArray, DlgVar, v1(0)), "KT_ED_STEP", v2) Then ChkPlus.Checked = (v2 = 2)
                     ChkPlus.Enabled = False
                     ChkPlus.Visible = ChkPlus.Checked
                 End If
@@ -354,8 +354,10 @@ Friend Class DlgNewRun
                 ' Polarity 6 allows only 2500 and 3200 A, polarity 8 allows only 2500 A, and ITC
                 ' with polarity 4 drops 630 A.
                 If (nS <> 6 Or nN = 2500 Or nN = 3200) And (nS <> 8 Or nN = 2500) Then
-                    If sName = "KTA" Or nS <> 4 Or nN <> 630 Then CbRating.Items.Add(Str(nN) & " A")
-                    If nN = nSelO Then nD = CbRating.Items.Count - 1
+                    If sName = "KTA" Or nS <> 4 Or nN <> 630 Then
+                        CbRating.Items.Add(Str(nN) & " A")
+                        If nN = nSelO Then nD = CbRating.Items.Count - 1
+                    End If
                 End If
             Next nProd
             If nD < 0 Then nD = 0
@@ -439,7 +441,7 @@ Friend Class DlgNewRun
 		If strModif = "" Then
             nI = AddXRecord("Run", strName, v1)
             ' Clear any RunProp left under this name before the new run uses it.
-            DelXRecord("RunProp", strName)
+            If nI = 0 Then DelXRecord("RunProp", strName)
         Else
             nI = ModifyXRecord("Run", strModif, v1)
             If nI = 0 Then

@@ -377,6 +377,7 @@ Friend Class DlgTapOff
             UpdateImg(Me.Img, elt, 0)
             first = True
             col = False
+            s = IIf((elt And &H7E00S) = &H5000S, "TxtRisk", "OptTapOff8")
             For i = 1 To 8
                 Srisque = "OptTapOff" + Format(i, "0")
                 ctl = CType(Frame4.Controls(Srisque), System.Windows.Forms.RadioButton)

@@ -81,19 +81,19 @@ Module Run
                             Exit For
                         End If
                     Next
-                    If i >= 21 Or CurrentRun(3) = 0 Then GoTo nopol
+                    If i > 21 Or CurrentRun(3) = 0 Then GoTo nopol
                     For i = 1 To 21
                         If GetProdPol(prod, rate, i) = CurrentRun(3) Then
                             Exit For
                         End If
                     Next
-                    If i >= 21 Or CurrentRun(4) = 0 Then GoTo nopol
+                    If i > 21 Or CurrentRun(4) = 0 Then GoTo nopol
                     For i = 1 To 21
                         If GetProdOpt(prod, rate, CurrentRun(3), i) = CurrentRun(4) Then
                             Exit For
                         End If
                     Next
-                    If i < 21 Then RunEnabled = True
+                    If i <= 21 Then RunEnabled = True
                 End If
 nopol:
                 res = True
@@ -328,7 +328,8 @@ nopol:
             If num >= 0 And num <= UBound(KVar) Then
                 res = KVar(num)
                 If CBool(KVar2) Then
-                    GetParam("GaltaZo.CFG", prodf, "Option")
+                    ' An option that the config does not list comes back as GRAYED.
+                    If InStr(1, GetParam("GaltaZo.CFG", prodf, "Option"), CStr(res)) = 0 Then res = GRAYED
                 End If
             End If
         End If

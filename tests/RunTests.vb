@@ -17,14 +17,16 @@ Public Class RunTests
 
     <Fact>
     Public Sub NewRunRefusesBadCharactersAndTakenNames()
-        Dim lines As New List(Of String)(NewRunLines("A", "#0", "#0"))
-        lines.AddRange({"NEWRUN", "EdtName=A", "CbProduct=#1", "BtnOK", "OK", "EdtName=B|C", "BtnOK", "OK",
-                        "EdtName=B", "CbLayer=L:B", "BtnOK", "OK", "BtnCancel"})
-        Dim out As String = Typed(lines.ToArray())
+        Typed(NewRunLines("A", "#0", "#0"))
+        SetProp("A", "KT_ED_STEP", 2S)
+        Dim out As String = More("NEWRUN", "EdtName=A", "CbProduct=#1", "BtnOK", "OK", "EdtName=B|C", "BtnOK", "OK",
+                                 "EdtName=B", "CbLayer=L:B", "BtnOK", "OK", "BtnCancel")
         Assert.Contains("MSGBOX: " & GetMsg(690), out)
         Assert.Equal(2, UBound(Split(out, "MSGBOX: " & GetMsg(691))))
         Assert.Equal("KSAnew", Record("Run", "A")(1))
         Assert.Null(Record("Run", "B"))
+        ' The refused name keeps the properties of the run that holds it.
+        Assert.Equal(2, Record("RunProp", "A")(2))
     End Sub
 
     <Fact>
@@ -101,6 +103,14 @@ Public Class RunTests
         Assert.True(IsDisabled("Straight"))
         Assert.True(SetRun("R"))
         Assert.True(IsDisabled("Straight"))
+        ' An option that the config does not list leaves the run disabled.
+        SaveParam("GaltaZo.CFG", "KTA", "Option", "5")
+        Try
+            Assert.True(SetRun("T"))
+            Assert.True(IsDisabled("Straight"))
+        Finally
+            SaveParam("GaltaZo.CFG", "KTA", "Option", "15")
+        End Try
         Assert.False(SetRun("missing"))
         Assert.Equal("", CurrentRun(0))
         Assert.Null(Record("Current", "Run"))
