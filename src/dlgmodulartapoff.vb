@@ -251,7 +251,8 @@ Friend Class DlgModularTapOff
         If propname = "Config" Then
             ' top is offered only on front frames and rear only on bottom frames, while front2 and
             ' rear2 need a double frame. A selection hidden here is replaced by the first offered
-            ' position.
+            ' position, whose stored settings are then loaded.
+            Dim old As String = GetProp("Config")
             b = (GetProp("FramePos") = "front")
             EnableProp("Config", "top", b)
             EnableProp("Config", "rear", Not b)
@@ -261,6 +262,7 @@ Friend Class DlgModularTapOff
             SetProp("Config", "<")
 
             value = GetProp("Config")
+            If value <> old Then SaveConfig(value, False)
             If value = "acc" Then
                 SetCombo(4, "RailBar")
                 SetCombo(5, "Rail")
@@ -633,7 +635,7 @@ Friend Class DlgModularTapOff
         Dim edt As TextBox
         Dim cb As ComboBox
         Dim props As Object
-        Dim n As Short
+        Dim n As Integer
         Dim s As String
 
         If bRecurs Then
@@ -666,10 +668,10 @@ Private Sub UpdateDisplay()
     Dim config As String
         Dim ckey As Short
         Dim v As Short = 1
-        Dim v_A As Short
-        Dim v_B As Short
-        Dim v_C As Short
-        Dim v_D As Short
+        Dim v_A As Integer
+        Dim v_B As Integer
+        Dim v_C As Integer
+        Dim v_D As Integer
 
         ' Joins the fragments of all 13 slots, e.g. "/FramePos=front/FrameW=270/.../Config=front".
         ' It is filed under the current position before plates are counted, so the count sees the
@@ -698,9 +700,10 @@ Private Sub UpdateDisplay()
                 If config Is Nothing = False Then
                     pkey = GetPropConfig("PlateType", config)
                     If pkey <> "" And pkey <> "none" Then
-                        ' ckey holds the frame width. A failed cut-out check overwrites it with 1
-                        ' to 3, and only a value above 100 counts the plate.
-                        ckey = Val(GetProp("FrameW"))
+                        ' ckey holds the frame width less 6, as the limits shown beside the boxes. A
+                        ' failed cut-out check overwrites it with 1 to 3, and only a value above 100
+                        ' counts the plate.
+                        ckey = Val(GetProp("FrameW")) - 6
                         If pkey = "cutout" Then
                             ' A
                             v_A = Val(GetPropConfig("A", config))

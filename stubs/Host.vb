@@ -99,6 +99,8 @@ Public Module Host
             Dim k = s.IndexOf("="c), n = If(k < 0, s, s.Substring(0, k)).Trim(), c = f.Controls.Find(n, True)
             If c.Length = 0 Then Outp.WriteLine("No control " & n) : Return
             Dim x As Object = c(0), v = s.Substring(k + 1)
+            ' The driven control takes the focus, as a click or typing would, so a box left behind gets its Leave.
+            If c(0).CanSelect Then f.ActiveControl = c(0)
             If k < 0 Then
                 If TypeOf x Is Button Then x.PerformClick() Else x.Checked = True
             ElseIf TypeOf x Is CheckBox OrElse TypeOf x Is RadioButton Then
