@@ -74,13 +74,13 @@ Module Cat_KR
 
     Public Sub KRA_FLNG_Profiles_()
         ' Polarities 41 and 42 are treated as 4 here and in every routine below that clamps at 40.
-        Dim ipress As Short = CurrentRun(3)
-        If ipress >= 40 Then
-            ipress = 4
+        Dim polarity As Short = CurrentRun(3)
+        If polarity >= 40 Then
+            polarity = 4
         End If
         ' Example: polarity 3 gives 380, polarity 4 (and 41, 42) gives 480, and polarity 5 gives
         ' 580.
-        Dim iVConst As Short = CShort((ipress * 100) + 80)
+        Dim iVConst As Short = CShort((polarity * 100) + 80)
         KVar = New Object() {800, iVConst, 170, 1000, iVConst, 190, 1250, iVConst, 210,
             1600, iVConst, 270, 2000, iVConst, 310, 2500, iVConst, 350,
             3200, iVConst, 460, 4000, iVConst, 540, 5000, iVConst, 620}
@@ -108,12 +108,12 @@ Module Cat_KR
     End Sub
 
     Public Sub KRA_DB_Profiles_()
-        Dim ipress As Short = CurrentRun(3)
-        If ipress >= 40 Then
-            ipress = 4
+        Dim polarity As Short = CurrentRun(3)
+        If polarity >= 40 Then
+            polarity = 4
         End If
         Dim iVConst As Short
-        If ipress = 5 Then
+        If polarity = 5 Then
             iVConst = 314
         Else
             iVConst = 269
@@ -124,11 +124,11 @@ Module Cat_KR
             3200, iVConst, 406, 4000, iVConst, 490, 5000, iVConst, 566}
         ' Indexes 19 and 20 are the second and third values of the 3200 row, and 22 and 23 those
         ' of the 4000 row. Any change to the table layout must keep these positions.
-        If ipress = 4 Then
+        If polarity = 4 Then
             KVar(19) = 255
             KVar(20) = 425
         End If
-        If ipress = 5 Then
+        If polarity = 5 Then
             KVar(19) = 300
             KVar(20) = 425
             KVar(22) = 286
@@ -216,7 +216,7 @@ Module Cat_KR
 #Region "_Options"
 
     Public Sub KRA_Options_()
-        KVar = New Object() {CShort(1)}
+        KVar = New Object() {NONE}
     End Sub
 
     Public Sub KRC_Options_()
@@ -240,14 +240,14 @@ Module Cat_KR
 #Region "_Alims"
 
     Public Sub KRA_Alims_()
-        Dim rating As Short, ipress As Short
+        Dim rating As Short, polarity As Short
         ' A KVar or KVar2 that is not Short leaves the rating or polarity at 0. Rating 0 matches
         ' none of the rating tests below.
         If VarType(KVar) = VariantType.Short Then
             rating = KVar
         End If
         If VarType(KVar2) = VariantType.Short Then
-            ipress = KVar2
+            polarity = KVar2
         End If
         ' Rows of 12 values with the product code in the second column. The 12 passed to Modif
         ' equals this row length.
@@ -299,16 +299,16 @@ Module Cat_KR
 
         ' 4256 is section 4096 plus variant 160, the part shared by codes 4257 and 4258 above.
         ' Likewise 4288 covers 4289 and 4290, and 4320 covers 4321 and 4322.
-        If ipress <> 3 And ipress <> 41 Then
+        If polarity <> 3 And polarity <> 41 Then
             Modif(4256S, -1S, 0)
         End If
 
         ' 3+N + PEN
-        If ipress <> 4 And ipress <> 42 And ipress <> 5 Then
+        If polarity <> 4 And polarity <> 42 And polarity <> 5 Then
             Modif(4288S, -1S, 0)
         End If
         ' 3+N+PE
-        If ipress <> 5 Then
+        If polarity <> 5 Then
             Modif(4320S, -1S, 0)
         End If
         ' For KRC the rating was converted first, so this is reached by KRC 6300.
@@ -374,12 +374,12 @@ Module Cat_KR
         If VarType(KVar) = VariantType.Short Then
             rating = KVar
         End If
-        Dim ipress As Short
+        Dim polarity As Short
         If VarType(KVar2) = VariantType.Short Then
-            ipress = KVar2
+            polarity = KVar2
         End If
-        If ipress >= 40 Then
-            ipress = 4
+        If polarity >= 40 Then
+            polarity = 4
         End If
         ' Rows of 9 values with the code in the second column. 7264 is the variant-96 straight
         ' drawn as KR_atn. 5638 is the sub-6 straight that KR__Straight3D_ draws with the extra F
@@ -395,7 +395,7 @@ Module Cat_KR
         Modif(KVar, 1, 9)
 
         '3+N + PEN
-        If ipress <> 4 And ipress <> 5 Then
+        If polarity <> 4 And polarity <> 5 Then
             Modif(7264S, -1S, 0)
         End If
         '5000 small line
@@ -425,12 +425,12 @@ Module Cat_KR
         If VarType(KVar) = VariantType.Short Then
             rating = KVar
         End If
-        Dim ipress As Short
+        Dim polarity As Short
         If VarType(KVar2) = VariantType.Short Then
-            ipress = KVar2
+            polarity = KVar2
         End If
-        If ipress >= 40 Then
-            ipress = 4
+        If polarity >= 40 Then
+            polarity = 4
         End If
         ' Ratings up to 2500 use the short lengths; 3200 and above use the long ones.
         If rating <= 2500 Then
@@ -471,7 +471,7 @@ Module Cat_KR
         End Select
         ' The 800 value of 90 is never raised. The others gain 10 for polarity 5, e.g. 145 becomes
         ' 155 at 1600.
-        If R3 > 90 And ipress = 5 Then
+        If R3 > 90 And polarity = 5 Then
             R3 += 10
         End If
 
@@ -589,17 +589,17 @@ Module Cat_KR
         KVar = ""
         Dim iparam As Object = Nothing
         Dim Vref, sng1 As Short
-        Dim width As Short = CurrentRun(2)
-        Dim ipress As Short = CurrentRun(3)
-        If ipress >= 40 Then
-            ipress = 4
+        Dim rating As Short = CurrentRun(2)
+        Dim polarity As Short = CurrentRun(3)
+        If polarity >= 40 Then
+            polarity = 4
         End If
         ' Position 3 takes the last letter of CurrentRun(1), so 'KRA' gives 'A'.
         If Mid(ref, 3, 1) = "?" Then
             ref = Left(ref, 2) & Right(CurrentRun(1), 1) & Mid(ref, 4)
         End If
         If Mid(ref, 8, 1) = "?" Then
-            ref = Left(ref, 7) & Format(ipress, "0") & Mid(ref, 9)
+            ref = Left(ref, 7) & Format(polarity, "0") & Mid(ref, 9)
         End If
         Dim bbar As Boolean = (Mid(ref, 9, 2) = "ll")
         Dim sng2 As Short
@@ -623,9 +623,9 @@ Module Cat_KR
                     carac2 = Mid(ref, 6, 2)
                     If CurrentRun(1) = "KRA" Then
                         ' iparam is reused here as a Boolean.
-                        iparam = width > 2500
+                        iparam = rating > 2500
                     Else
-                        iparam = width > 3200
+                        iparam = rating > 3200
                     End If
                     If (carac2 = "LC" And iparam) Or carac2 = "FC" Then
                         sng1 = 1500
@@ -683,12 +683,12 @@ Module Cat_KR
                 End If
             End If
             If (sParam = 512 And Vref = 7) Or (sParam = 1536 And Vref = 4) Then
-                If ipress = 5 Then
+                If polarity = 5 Then
                     sng2 = 219
                 Else
                     ' Parameter 206 is used for polarity 3, 207 for 4 (and for 41 and 42 after
                     ' clamping), and 219 for 5.
-                    sng2 = 206 + ipress - 3
+                    sng2 = 206 + polarity - 3
                 End If
                 If FindParam(sng2, vParams, sParam, iparam) Then
                     sng2 = sParam
@@ -828,11 +828,11 @@ Module Cat_KR
 
             'parameters
             Dim pV1 As Short, pV2 As Short
-            Dim str1 As Boolean = False
+            Dim flag As Boolean = False
             ' Each name=value pair of the dimension string is appended as the upper-case name
             ' followed by the value, without separators: 'x=1000,n=3L' gives '-X1000N3L'.
-            Dim str2 As String = GetDim(params, str1)
-            pos = str2.IndexOf("=")
+            Dim dims As String = GetDim(params, flag)
+            pos = dims.IndexOf("=")
             ' IndexOf is zero-based and Mid is one-based. The increment converts between them, and
             ' the next search starts just after the '='. A string that starts with '=' yields no
             ' pairs.
@@ -840,23 +840,23 @@ Module Cat_KR
                 pos += 1
                 pV1 = pos - 1
                 While pV1 >= 0
-                    If pV1 = 0 OrElse (Mid(str2, pV1, 1) = "," Or Mid(str2, pV1, 1) = " ") Then
+                    If pV1 = 0 OrElse (Mid(dims, pV1, 1) = "," Or Mid(dims, pV1, 1) = " ") Then
                         Exit While
                     End If
                     pV1 -= 1
                 End While
                 pV2 = pos + 1
                 While pV2 <= 10000
-                    If pV2 > Len(str2) OrElse (Mid(str2, pV2, 1) = "," Or Mid(str2, pV2, 1) = " ") Then
+                    If pV2 > Len(dims) OrElse (Mid(dims, pV2, 1) = "," Or Mid(dims, pV2, 1) = " ") Then
                         Exit While
                     End If
                     pV2 += 1
                 End While
                 If pos - pV1 > 1 And pV2 - pos > 1 Then
-                    sPar &= Mid(str2, pV1 + 1, pos - pV1 - 1).ToUpper
-                    sPar &= Mid(str2, pos + 1, pV2 - pos - 1)
+                    sPar &= Mid(dims, pV1 + 1, pos - pV1 - 1).ToUpper
+                    sPar &= Mid(dims, pos + 1, pV2 - pos - 1)
                 End If
-                pos = str2.IndexOf("=", pos)
+                pos = dims.IndexOf("=", pos)
             End While
             If Len(sPar) > 0 Then
                 sPar = "-" & sPar
@@ -876,7 +876,7 @@ Module Cat_KR
         Dim posC, pos As Short
         Dim width As Short
 
-        Dim AjustUsed As Short = vParams(0) And 32256
+        Dim section As Short = vParams(0) And 32256
 
         ref = Replace(ref, "l=", "x=")
         ref = Replace(ref, "a=", "x=")
@@ -897,33 +897,33 @@ Module Cat_KR
         End If
 
         ' Feed sections 512, 1536 and 5120 report their length as z.
-        If AjustUsed = 512 Or AjustUsed = 1536 Or AjustUsed = 5120 Then
+        If section = 512 Or section = 1536 Or section = 5120 Then
             ref = Replace(ref, "x=", "z=")
-            If AjustUsed = 5120 Then
-                Dim ipress As Short = CurrentRun(3)
-                If ipress >= 40 Then
-                    ipress = 4
+            If section = 5120 Then
+                Dim polarity As Short = CurrentRun(3)
+                If polarity >= 40 Then
+                    polarity = 4
                 End If
                 ' These width formulas match DimBar(2) in KR__Alim3D_ for section 5120, including
                 ' the cap of 480, so change both together. Example: variant 224, 20 for parameter
                 ' 222 and polarity 5 give 100 + 20 + 40 = 160.
-                Dim VariAdj As Object = vParams(0) And 480
-                If VariAdj = 192 Then
+                Dim variantBits As Object = vParams(0) And 480
+                If variantBits = 192 Then
                     Const sRatV As Short = 221
                     If Not FindParam(sRatV, vParams, vVal, iparam) Then
                         vVal = 0
                     End If
                     width = 95 + vVal
-                ElseIf VariAdj = 224 Then
+                ElseIf variantBits = 224 Then
                     Const sRatV As Short = 222
                     If Not FindParam(sRatV, vParams, vVal, iparam) Then
                         vVal = 0
                     End If
                     width = 100 + vVal
-                    If ipress = 5 Then
+                    If polarity = 5 Then
                         width += 40
                     End If
-                ElseIf VariAdj = 256 Then
+                ElseIf variantBits = 256 Then
                     Const sRatV As Short = 222
                     If Not FindParam(sRatV, vParams, vVal, iparam) Then
                         vVal = 0
@@ -969,10 +969,10 @@ Module Cat_KR
         RatV = "n="
         ' No polarity is added for the end closure (3584) or for the accessory sections 20992 to
         ' 23552, except the joint codes 20993 and 23553.
-        If AjustUsed = 3584 Then
+        If section = 3584 Then
             RatV = ""
         End If
-        If (AjustUsed = 20992 Or AjustUsed = 21504 Or AjustUsed = 22016 Or AjustUsed = 22528 Or AjustUsed = 23040 Or AjustUsed = 23552) AndAlso
+        If (section = 20992 Or section = 21504 Or section = 22016 Or section = 22528 Or section = 23040 Or section = 23552) AndAlso
             (vParams(0) <> 20993 And vParams(0) <> 23553) Then
             RatV = ""
         End If
@@ -1009,19 +1009,19 @@ Module Cat_KR
     Private Function TxtRating(ByRef k As Short) As String
         Dim sref As String
         Dim ratV As Short
-        Dim iwidth As Short = CurrentRun(2)
+        Dim rating As Short = CurrentRun(2)
         Dim p1 As Short
         Dim txT As Short
 
         If k < 1 Then
-            sref = Format(iwidth, "0000")
+            sref = Format(rating, "0000")
         Else
             Run.Execute("_Profiles")
 
             ratV = KVar(2)
             p1 = UBound(KVar) - 2
             While p1 >= 0
-                If iwidth = KVar(p1) Then
+                If rating = KVar(p1) Then
                     txT = KVar(p1 + 1)
                     ratV = KVar(p1 + 2)
                     Exit While
@@ -1031,9 +1031,9 @@ Module Cat_KR
 
             If k = 2 Then
                 If p1 + 3 <= UBound(KVar) Then
-                    iwidth = KVar(p1 + 3)
+                    rating = KVar(p1 + 3)
                 End If
-                sref = Format(iwidth, "0000")
+                sref = Format(rating, "0000")
             ElseIf k = 1 Then
                 sref = Format(ratV, "0000")
             Else
@@ -1101,27 +1101,27 @@ Module Cat_KR
     ''' </summary>
     Public Sub KR__Straight3D_()
         'line - direct line
-        Dim lign As Short
+        Dim code As Short
         Dim vParams As Object
-        Dim Lr As Short, retract As Short, width As Short, height As Short, ang2 As Short, val As Short
+        Dim Lr As Short, retract As Short, width As Short, height As Short, subNo As Short, shift As Short
         Dim vParam As Object = Nothing, iparam As Object = Nothing
         Dim bl As Autodesk.AutoCAD.Interop.Common.AcadBlockReference
         Dim feature As String, chMat As String = Nothing, sau As String
         Dim BarP(2) As Double
         vParams = KVar
-        lign = vParams(0)
+        code = vParams(0)
         Dim bInv As Boolean = False
         Dim bInv2, bThr As Boolean
         If FindParam(218, vParams, vParam, iparam) AndAlso vParam > 0 Then
             bInv = True
         End If
         bThr = bInv
-        Dim sctn As Integer = lign And 32256
+        Dim sctn As Integer = code And 32256
         bInv2 = False
-        ang2 = lign And 31
+        subNo = code And 31
         ' Sub 6 (code 5638) and code 7522 add the shifted F profile, running from 150 to width −
         ' 150.
-        If ang2 = 6 Or lign = 7522 Then
+        If subNo = 6 Or code = 7522 Then
             bZF = True
         End If
 
@@ -1147,7 +1147,7 @@ Module Cat_KR
             sau = CurrentRun(1)
             ' Variant 96 (7264) has a reversed second half (bInv2). Variant 352 (7521, 7522) moves
             ' the block 100 toward one end.
-            Select Case lign And 480
+            Select Case code And 480
                 Case 96
                     feature = "KR_atn"
                     bInv2 = True
@@ -1158,17 +1158,17 @@ Module Cat_KR
                 Case 352
                     feature = "KR_aru"
                     bZF = True
-                    If ang2 = 1 Then
-                        val = 100
+                    If subNo = 1 Then
+                        shift = 100
                     Else
-                        val = -100
+                        shift = -100
                     End If
                 Case Else 'default DB
                     feature = "KR_adb"
                     chMat = "_DB"
             End Select
 
-            BarP(0) += val
+            BarP(0) += shift
 
             bl = Insert(feature, BarP, 1, 0)
             If bl IsNot Nothing And Right(feature, 1) <> "0" Then
@@ -1182,22 +1182,22 @@ Module Cat_KR
             CurrentRun(1) = sau
             ' For 7521 the first half is drawn with bZF False and the second with True. For 7522,
             ' set True above, it is the reverse.
-            If lign = 7521 Then
+            If code = 7521 Then
                 bZF = False
             End If
             Lr = KVar
 
-            ' The two halves use +val and −val, so together with the 2 × Lr step the total stays
-            ' width − 2 × retract. Example: width 3000, retract 50, Lr 200, val 100 gives 1350 +
+            ' The two halves use +shift and −shift, so together with the 2 × Lr step the total stays
+            ' width − 2 × retract. Example: width 3000, retract 50, Lr 200, shift 100 gives 1350 +
             ' 400 + 1150 = 2900.
-            Call InsertProfile(width / 2 - retract - Lr + val, bThr, "")
+            Call InsertProfile(width / 2 - retract - Lr + shift, bThr, "")
 
             Call UCS("TRANSX", Lr + Lr, Nothing, Nothing)
 
-            If lign = 7521 Then
+            If code = 7521 Then
                 bZF = True
             End If
-            If lign = 7522 Then
+            If code = 7522 Then
                 bZF = False
             End If
 
@@ -1213,7 +1213,7 @@ Module Cat_KR
                 Call UCS("ROTZ", Nothing, 180, 0)
                 Call UCS("TRANSX", width / 2 - retract - Lr, Nothing, Nothing)
             Else
-                Call InsertProfile(width / 2 - retract - Lr - val, bThr, "")
+                Call InsertProfile(width / 2 - retract - Lr - shift, bThr, "")
             End If
         End If
 
@@ -1236,56 +1236,56 @@ Module Cat_KR
     ''' </summary>
     Public Sub KR__Elbow3D_()
         'elbow - directional change
-        Dim val, ang2, ang As Short
+        Dim section, subNo, variantBits As Short
         Dim vParams As Object
-        Dim Sa As Short, Sb As Short, Lo As Short
+        Dim retract As Short, height As Short, Lo As Short
         Dim vParam As Object = Nothing, pLng As Object, iparam As Object = Nothing
         Dim bInv, bThr As Boolean
         Dim BarP(2) As Double
 
         vParams = KVar
-        val = vParams(0) And 32256
-        ang = vParams(0) And 480
+        section = vParams(0) And 32256
+        variantBits = vParams(0) And 480
         bInv = False
         Dim bl As Autodesk.AutoCAD.Interop.Common.AcadBlockReference
         If FindParam(218, vParams, vParam, iparam) AndAlso vParam > 0 Then
             bInv = True
         End If
         bThr = bInv
-        ang2 = vParams(0) And 31
+        subNo = vParams(0) And 31
         ' Subs 1 and 4 add the shifted F profile, inset by 150 at both ends. It is drawn inside
         ' PUSH/POP so the UCS is unchanged for the main path.
-        If ang2 = 1 Or ang2 = 4 Then
+        If subNo = 1 Or subNo = 4 Then
             bZF = True
         End If
-        Call KR_Begin3D(Sa, Sb, True, bInv)
+        Call KR_Begin3D(retract, height, True, bInv)
 
         If bZF Then
             Call UCS("PUSH", Nothing, Nothing, Nothing)
-            Call UCS("TRANSX", 150 - Sa, Nothing, Nothing)
+            Call UCS("TRANSX", 150 - retract, Nothing, Nothing)
             pLng = GetPathFromParams(vParams, 150, 150, 1)
             Call InsertProfile(pLng, bThr, "F")
             Call UCS("POP", Nothing, Nothing, Nothing)
         End If
 
         Call UCS("PUSH", Nothing, Nothing, Nothing)
-        pLng = GetPathFromParams(vParams, Sa, Sa, 1)
+        pLng = GetPathFromParams(vParams, retract, retract, 1)
         Call InsertProfile(pLng, bThr, "")
 
-        Call UCS("TRANSX", Sa, Nothing, Nothing)
+        Call UCS("TRANSX", retract, Nothing, Nothing)
 
         KR_End3D(bInv)
 
         ' POP+PUSH returns to the saved start for the second leg and saves that start again.
-        If val = 11 << 10 Then
+        If section = 11 << 10 Then
             Call UCS("POP+PUSH", Nothing, Nothing, Nothing)
-            pLng = GetPathFromParams(vParams, Sa, Sa, 2)
+            pLng = GetPathFromParams(vParams, retract, retract, 2)
             Call InsertProfile(pLng, bThr, "")
 
-            Call UCS("TRANSX", Sa, Nothing, Nothing)
+            Call UCS("TRANSX", retract, Nothing, Nothing)
             KR_End3D(bInv)
 
-            If ang2 = 3 Then
+            If subNo = 3 Then
                 Call Run.Execute("_Profiles")
                 'find the height of the bar
                 For lign As Integer = UBound(KVar) - 2 To 0 Step -3
@@ -1303,7 +1303,7 @@ Module Cat_KR
                 BarP(1) = (Lo - 150) / 2
                 BarP(2) = 0
 
-                If ang = 32 Then
+                If variantBits = 32 Then
                     Call UCS("ROTX", Nothing, 180, Nothing)
                 End If
 
@@ -1326,21 +1326,21 @@ Module Cat_KR
     ''' </summary>
     Public Sub KR__Alim3D_()
         'feed unit
-        Dim val, ang, ang2 As Short
+        Dim section, variantBits, subNo As Short
         Dim vParams As Object
-        Dim nclr, Sb, Sa, EnHM, pos, bh, Lr, sng2 As Short
+        Dim runRating, height, retract, EnHM, pos, bh, Lr, barFlags As Short
         Dim DimBar(2) As Short
         Dim BarP(4) As Double
 
         vParams = KVar
-        val = vParams(0) And 32256
-        ang = vParams(0) And 480
-        ang2 = vParams(0) And 31
-        nclr = CurrentRun(2)
+        section = vParams(0) And 32256
+        variantBits = vParams(0) And 480
+        subNo = vParams(0) And 31
+        runRating = CurrentRun(2)
         Dim sLh, iRating As Short
-        Dim ipress As Short = CurrentRun(3)
-        If ipress >= 40 Then
-            ipress = 4
+        Dim polarity As Short = CurrentRun(3)
+        If polarity >= 40 Then
+            polarity = 4
         End If
         Dim vParam As Object = Nothing, iparam As Object = Nothing
         Dim sau As String = Nothing
@@ -1354,13 +1354,13 @@ Module Cat_KR
         End If
         bInv = bThr
 
-        If val = 3584 Then
+        If section = 3584 Then
             bl = Insert("KR_close", PT000, 1, 0)
             If bl IsNot Nothing Then
                 Call ExplodeStretch(bl, True, False, "0")
             End If
 
-        ElseIf val <> 4096 Then
+        ElseIf section <> 4096 Then
             If FindParam(220, vParams, vParam, iparam) Then
                 BarP(0) = vParam
             End If
@@ -1377,7 +1377,7 @@ Module Cat_KR
 
             Call Run.Execute("_Profiles")
             For pos = UBound(KVar) - 2 To 0 Step -3
-                If nclr = KVar(pos) Then
+                If runRating = KVar(pos) Then
                     Lr = KVar(pos + 1)
                     bh = KVar(pos + 2)
                     Exit For
@@ -1389,9 +1389,9 @@ Module Cat_KR
 
             If Not FindParam(208, vParams, vParam, iparam) Then
                 sHV = True
-                If val = 512 Or val = 1536 Then
+                If section = 512 Or section = 1536 Then
                     sau = "KR_flng"
-                ElseIf val = 2048 Then
+                ElseIf section = 2048 Then
                     sau = "KR_cbl"
                     ' The block size follows the profile height: up to 90 gives 400, up to 150
                     ' gives 600, up to 270 gives 800, and anything higher 900. Example: bh 130
@@ -1408,31 +1408,31 @@ Module Cat_KR
                 End If
             End If
 
-            If val = 512 Or val = 2048 Then
-                If ang = 160 Then
-                    If ipress < 5 Then
+            If section = 512 Or section = 2048 Then
+                If variantBits = 160 Then
+                    If polarity < 5 Then
                         dVal = 85 + BarP(1)
                     Else
                         dVal = 125 + BarP(1)
                     End If
-                ElseIf ang = 288 Then
+                ElseIf variantBits = 288 Then
                     dVal = bh + 100
                     If dVal > 370 Then
                         dVal = 370
                     End If
                     ' Example: polarity 4 with 10 for parameter 222 gives 3 × 42 + 2 × 10 + 80 =
                     ' 226.
-                    DimBar(2) = (ipress - 1) * 42 + (ipress - 2) * BarP(1) + 80
+                    DimBar(2) = (polarity - 1) * 42 + (polarity - 2) * BarP(1) + 80
                 Else
                     dVal = 156
                 End If
                 DimBar(0) = dVal
                 sLh = dVal
-                bTherm = ang = 160 Or ang = 288
+                bTherm = variantBits = 160 Or variantBits = 288
             End If
 
-            If val = 1536 Then
-                If ang = 96 Then
+            If section = 1536 Then
+                If variantBits = 96 Then
                     If sHV Then
                         dVal = 50
                     Else
@@ -1441,27 +1441,27 @@ Module Cat_KR
                     DimBar(0) = Lr + dVal
                 Else
                     DimBar(0) = bh + 50
-                    If ang = 160 Or ang = 320 Then
+                    If variantBits = 160 Or variantBits = 320 Then
                         dVal = BarP(2) + 40
                         DimBar(2) = Lr + dVal
                         BarP(4) = (DimBar(2) - BarP(2)) / 2 - 40
-                        If ang = 160 Then
+                        If variantBits = 160 Then
                             BarP(4) = -BarP(4)
                         End If
                     Else
                         ' Same form with 36 per step: polarity 4 with 10 gives 108 + 20 + 80 =
                         ' 208.
-                        DimBar(2) = (ipress - 1) * 36 + (ipress - 2) * BarP(1) + 80
+                        DimBar(2) = (polarity - 1) * 36 + (polarity - 2) * BarP(1) + 80
                         dVal = (bh - Lr) / 2
                     End If
                 End If
-                bTherm = ang = 192
+                bTherm = variantBits = 192
             End If
 
             ' Keep this in step with the 5120 width in KR__FinishDim_.
-            If val = 5120 Then
-                If ang = 256 Then
-                    DimBar(0) = (ipress - 1) * 42 + (ipress - 2) * BarP(1) + 80
+            If section = 5120 Then
+                If variantBits = 256 Then
+                    DimBar(0) = (polarity - 1) * 42 + (polarity - 2) * BarP(1) + 80
                     dVal = bh + BarP(1) + 140
                     If dVal > 480 Then
                         dVal = 480
@@ -1469,17 +1469,17 @@ Module Cat_KR
                     DimBar(2) = dVal
                 Else
                     DimBar(0) = bh + 50
-                    If ang = 192 Then
+                    If variantBits = 192 Then
                         dVal = 95 + BarP(2)
                     Else
                         dVal = 100 + BarP(1)
-                        If ipress = 5 Then
+                        If polarity = 5 Then
                             dVal = dVal + 40
                         End If
                     End If
                     DimBar(2) = dVal
                 End If
-                bTherm = ang = 224 Or ang = 256
+                bTherm = variantBits = 224 Or variantBits = 256
                 dVal = 40
                 dVal = dVal - DimBar(2) / 2
                 If bTherm Then
@@ -1487,7 +1487,7 @@ Module Cat_KR
                 Else
                     BarP(4) = BarP(2) / 2 + dVal
                 End If
-                If ang = 256 Then
+                If variantBits = 256 Then
                     BarP(4) = -BarP(4)
                 End If
             End If
@@ -1505,17 +1505,17 @@ Module Cat_KR
             DimBar(1) = 0
 
             If CurrentRun(1) = "KRC" Then
-                iRating = KRC2KRA(nclr, True)
+                iRating = KRC2KRA(runRating, True)
             Else
-                iRating = nclr
+                iRating = runRating
             End If
 
             ' KRA 5000 is drawn as a 2500 transition raised by 188 on Z. vParams refers to the
             ' same array as KVar, so it also sees the variant 320 written here. This PUSH is
             ' popped at the end only for variant 320.
             If CurrentRun(1) = "KRA" And iRating = 5000 Then
-                ang = 320
-                KVar(0) = val + ang + ang2
+                variantBits = 320
+                KVar(0) = section + variantBits + subNo
                 CurrentRun(2) = 2500
                 iRating = 2500
                 Call UCS("PUSH+TRANSZ", 188, Nothing, Nothing)
@@ -1531,11 +1531,11 @@ Module Cat_KR
 
         ' Subs 1, 3, 4, 7 and 8 are drawn from the other side: the UCS is turned 180 about Z and
         ' the ending is started with begin False.
-        bThr2 = ang2 <> 1 And ang2 <> 3 And ang2 <> 4 And ang2 <> 7 And ang2 <> 8
+        bThr2 = subNo <> 1 And subNo <> 3 And subNo <> 4 And subNo <> 7 And subNo <> 8
         If bThr2 Then
             If EnHM > 0 Then
-                Call KR_Begin3D(Sa, Sb, True, bThr)
-                vParam = GetPathFromParams(vParams, Sa, sLh, 1)
+                Call KR_Begin3D(retract, height, True, bThr)
+                vParam = GetPathFromParams(vParams, retract, sLh, 1)
 
                 ' iRating reaches 5000 only for KRC 6300, because KRA 5000 was set to 2500 above.
                 ' The profile is split into 35 and the rest, and the rest is drawn under the '_RT'
@@ -1557,14 +1557,14 @@ Module Cat_KR
             End If
 
         Else
-            If val = 4096 Or val = 512 Then
+            If section = 4096 Or section = 512 Then
                 Call UCS("TRANSX", EnHM, 0, 0)
             End If
             Call UCS("ROTZ", Nothing, 180, 0)
 
             If EnHM > 0 Then
-                Call KR_Begin3D(Sa, Sb, False, bThr)
-                vParam = GetPathFromParams(vParams, sLh, Sa, 1)
+                Call KR_Begin3D(retract, height, False, bThr)
+                vParam = GetPathFromParams(vParams, sLh, retract, 1)
 
                 If iRating = 5000 Then
                     EnHM = vParam(0) - 35
@@ -1590,11 +1590,11 @@ Module Cat_KR
             If bThr2 Then
                 Call UCS("PUSH+ROTX", Nothing, 180, Nothing)
             End If
-            sng2 = 0
-            If val = 512 Or val = 2048 Then
+            barFlags = 0
+            If section = 512 Or section = 2048 Then
                 Call UCS("TRANSX", DimBar(0), Nothing, Nothing)
 
-                If ang = 288 Then
+                If variantBits = 288 Then
                     Call UCS("ROTX", Nothing, 90, 0)
                 End If
                 If Not bThr Then
@@ -1602,86 +1602,86 @@ Module Cat_KR
                 End If
             End If
 
-            If val = 1536 Then
+            If section = 1536 Then
                 pos = -DimBar(1)
                 If FindParam(204, vParams, vParam, iparam) Then
                     pos = pos + vParam
                 End If
                 Call UCS("TRANSX", pos, Nothing, Nothing)
 
-                If ang2 = 8 Or ang2 = 10 Or ang2 = 3 Or ang2 = 6 Then
+                If subNo = 8 Or subNo = 10 Or subNo = 3 Or subNo = 6 Then
                     Call UCS("ROTZ", Nothing, 90, 0)
-                    sng2 += 8
+                    barFlags += 8
                 Else
                     Call UCS("ROTZ", Nothing, -90, 0)
                     Call UCS("ROTX", Nothing, 180, 0)
                 End If
 
-                If ang = 96 Then
+                If variantBits = 96 Then
                     Call UCS("TRANSX", DimBar(0) - Lr / 2, Nothing, Nothing)
                 Else
                     dVal = (DimBar(2) - Lr) / 2
-                    If ang = 320 Or ang = 192 Then
+                    If variantBits = 320 Or variantBits = 192 Then
                         dVal = -dVal
-                        ' Bit 8 of sng2 is toggled for each mirroring, so two mirrorings cancel.
+                        ' Bit 8 of barFlags is toggled for each mirroring, so two mirrorings cancel.
                         ' Bit 4 marks bTherm. The value is passed to MakeBars.
-                        If (sng2 And 8) <> 0 Then
-                            sng2 -= 8
+                        If (barFlags And 8) <> 0 Then
+                            barFlags -= 8
                         Else
-                            sng2 += 8
+                            barFlags += 8
                         End If
                     End If
-                    If ang <> 192 Then
+                    If variantBits <> 192 Then
                         Call UCS("TRANSX", dVal, Nothing, Nothing)
                     End If
                     Call UCS("TRANSZ", DimBar(0) - bh / 2, Nothing, Nothing)
                     Call UCS("ROTY", Nothing, 90, 0)
                 End If
                 If bThr Then
-                    If (sng2 And 8) <> 0 Then
-                        sng2 -= 8
+                    If (barFlags And 8) <> 0 Then
+                        barFlags -= 8
                     Else
-                        sng2 += 8
+                        barFlags += 8
                     End If
                 End If
             End If
 
-            If val = 5120 Then
+            If section = 5120 Then
                 Call UCS("TRANSX", DimBar(2) / 2, Nothing, Nothing)
-                If ang <> 256 Then
-                    If ang2 = 3 Or ang2 = 6 Then
+                If variantBits <> 256 Then
+                    If subNo = 3 Or subNo = 6 Then
                         Call UCS("ROTY", Nothing, 90, 0)
                     Else
                         Call UCS("ROTY", Nothing, -90, 0)
                         Call UCS("ROTX", Nothing, 180, 0)
-                        sng2 += 8
+                        barFlags += 8
                     End If
                     Call UCS("TRANSX", DimBar(0) - bh / 2, Nothing, Nothing)
                     Call UCS("ROTX", Nothing, 180, 0)
                 Else
-                    If ang2 = 8 Or ang2 = 10 Then
+                    If subNo = 8 Or subNo = 10 Then
                         Call UCS("ROTY", Nothing, -90, 0)
                     Else
                         Call UCS("ROTY", Nothing, 90, 0)
                         Call UCS("ROTX", Nothing, 180, 0)
-                        sng2 += 8
+                        barFlags += 8
                     End If
                     Call UCS("ROTZ", Nothing, 90, 0)
                     Call UCS("TRANSX", DimBar(0) - Lr / 2, Nothing, Nothing)
                 End If
                 If bThr Then
-                    If (sng2 And 8) <> 0 Then
-                        sng2 -= 8
+                    If (barFlags And 8) <> 0 Then
+                        barFlags -= 8
                     Else
-                        sng2 += 8
+                        barFlags += 8
                     End If
                 End If
             End If
 
             If bTherm Then
-                sng2 += 4
+                barFlags += 4
             End If
-            Call MakeBars(vParams, DimBar, BarP, sng2)
+            Call MakeBars(vParams, DimBar, BarP, barFlags)
 
             If sau IsNot Nothing Then
                 bl = Insert(sau, PT000, 1, 0)
@@ -1702,7 +1702,7 @@ Module Cat_KR
         ' The KTA side is drawn with the KTA run and the KRA-equivalent rating, and afterwards the
         ' series and rating are restored. For KRC 6300, two KTA endings at 2500 are drawn, at +188
         ' and −188 on Z.
-        If val = 4096 Then
+        If section = 4096 Then
             Call UCS("TRANSX", sLh, Nothing, Nothing)
             Call UCS("PUSH+ROTZ", Nothing, 180, 0)
 
@@ -1723,20 +1723,20 @@ Module Cat_KR
             If iRating = 1 Then
                 Call UCS("PUSH+TRANSZ", 188, Nothing, Nothing)
             End If
-            Call KT_Begin3D(Sa, Sb, Not bThr2, iRating)
-            Call InsertProfile(sLh - Sa, bInv2, "RT")
+            Call KT_Begin3D(retract, height, Not bThr2, iRating)
+            Call InsertProfile(sLh - retract, bInv2, "RT")
             If iRating = 1 Then
                 Call UCS("POP", Nothing, Nothing, Nothing)
                 Call UCS("TRANSZ", -188, Nothing, Nothing)
-                Call KT_Begin3D(Sa, Sb, Not bThr2, 2)
-                Call InsertProfile(sLh - Sa, bInv2, "RT")
+                Call KT_Begin3D(retract, height, Not bThr2, 2)
+                Call InsertProfile(sLh - retract, bInv2, "RT")
                 Call UCS("TRANSZ", 188, Nothing, Nothing)
             End If
             CurrentRun(1) = sau
-            CurrentRun(2) = nclr
+            CurrentRun(2) = runRating
             Call UCS("POP", Nothing, Nothing, Nothing)
             ' Pops the extra level pushed for KRA 5000.
-            If ang = 320 Then
+            If variantBits = 320 Then
                 Call UCS("POP", Nothing, Nothing, Nothing)
             End If
         End If
@@ -1765,11 +1765,11 @@ Module Cat_KR
 #Region "_FinishDev"
 
     Public Sub KR__FinishDev_()
-        Dim ref As Short
+        Dim code As Short
         Dim vParams As Object = KVar
-        ref = vParams(0)
-        Dim sctn As Short = ref And 32256
-        Dim val As Short = ref And 480
+        code = vParams(0)
+        Dim sctn As Short = code And 32256
+        Dim variantBits As Short = code And 480
         Dim vDev As Object, vParam As Object = Nothing, iparam As Object = Nothing
         Dim bInv2 As Boolean = False
         If FindParam(218, vParams, vParam, iparam) AndAlso vParam > 0 Then
@@ -1778,11 +1778,11 @@ Module Cat_KR
 
         ' An FM joint (20994) also gets a plain joint (23553), inserted only when FindUdev returns
         ' 0.
-        If ref = 20994 Then
+        If code = 20994 Then
             ' conversion KR_jointFM to KR_joint -> insert
-            ref = 23553
-            vDev = New Object() {ref}
-            If FindUdev(ref, vDev) = 0 Then
+            code = 23553
+            vDev = New Object() {code}
+            If FindUdev(code, vDev) = 0 Then
                 Call InsertDev3D(vDev, bInv2)
             End If
         End If
@@ -1790,8 +1790,8 @@ Module Cat_KR
 
         ' The split 5000 transition gets a second device, code 4448 plus the sub-number (4448 =
         ' 4096 + 352), at −188 on Z with the rating set to 2500. The rating is then set to 5000.
-        If sctn = 4096 And val = 320 Then
-            vDev = New Object() {CShort(4448 + (ref And 31)), 200S, 600, 0}
+        If sctn = 4096 And variantBits = 320 Then
+            vDev = New Object() {CShort(4448 + (code And 31)), 200S, 600, 0}
             Call UCS("PUSH+TRANSZ", -188, Nothing, Nothing)
             CurrentRun(2) = 2500
             Call InsertDev3D(vDev, bInv2)

@@ -66,35 +66,35 @@ Module Cat_KT
             rating = KVar
         End If
         ' pos,barre a gauche (1), barre a droite (-1)
-        KVar = New Object() {3S, 4S, 5S, 6S, 7S, 8S}
-        If rating <> 2500 And rating <> 3200 Then KVar(3) = CShort(-1)
-        If rating <> 2500 Then KVar(5) = CShort(-1)
+        KVar = New Object() {TRIPE, TRINPE, TRIN2PE, TRINNPE, TRINPER, TRIPEN8}
+        If rating <> 2500 And rating <> 3200 Then KVar(3) = GRAYED
+        If rating <> 2500 Then KVar(5) = GRAYED
     End Sub
 
     Public Sub KTC_Polarities_()
-        KVar = New Object() {3S, 4S, 5S, 7S}
+        KVar = New Object() {TRIPE, TRINPE, TRIN2PE, TRINPER}
     End Sub
 
     ''' <summary>
     ''' Option 5 is offered only for rating 2500 with type 6 to 8 in KVar2.
     ''' </summary>
     Public Sub KTA_Options_()
-        Dim rating As Short, type As Short
+        Dim rating As Short, polarity As Short
         If VarType(KVar) = VariantType.Short Then
             rating = KVar
         End If
         If VarType(KVar2) = VariantType.Short Then
-            type = KVar2
+            polarity = KVar2
         End If
-        If rating = 2500 And type >= 6 And type <= 8 Then
-            KVar = New Object() {1S, 5S}
+        If rating = 2500 And polarity >= 6 And polarity <= 8 Then
+            KVar = New Object() {NONE, RALG}
         Else
-            KVar = New Object() {1S}
+            KVar = New Object() {NONE}
         End If
     End Sub
 
     Public Sub KTC_Options_()
-        KVar = New Object() {1S}
+        KVar = New Object() {NONE}
     End Sub
 
     Public Sub KTA_Caps_()
@@ -190,16 +190,16 @@ Module Cat_KT
         ' 4354 and 5123 to 5126 under mask &H7E00) escape the -1 mark only for KTA 2500 with
         ' outlet 6, 7 or 8. A KTC run always marks them.
         If rating <> 2500 Or outlet <> 6 And outlet <> 7 And outlet <> 8 Or CurrentRun(1) <> "KTA" Then
-            Modif(CShort(2048), CShort(-1), 0)
-            Modif(CShort(4096), CShort(-1), 0)
-            Modif(CShort(5120), CShort(-1), 0)
+            Modif(2048S, -1S, 0)
+            Modif(4096S, -1S, 0)
+            Modif(5120S, -1S, 0)
         End If
         ' 5000 also marks 576, 1696 and 1728: the rows 577–578, 1697–1698 and 1729–1730 with their
         ' low five bits cleared.
         If rating = 5000 Then
-            Modif(CShort(576), CShort(-1), 0)
-            Modif(CShort(1696), CShort(-1), 0)
-            Modif(CShort(1728), CShort(-1), 0)
+            Modif(576S, -1S, 0)
+            Modif(1696S, -1S, 0)
+            Modif(1728S, -1S, 0)
         End If
     End Sub
 
@@ -263,52 +263,52 @@ Module Cat_KT
         ' 7328 escapes the mark only for ratings 1000 to 3200 and 7360 only for 1000 to 1600, in
         ' both cases outside outlets 6 and 8.
         If rating < 1000 Or rating > 3200 Or outlet = 6 Or outlet = 8 Then
-            Modif(CShort(7328), CShort(-1), 0)
+            Modif(7328S, -1S, 0)
         End If
         If rating < 1000 Or rating > 1600 Or outlet = 6 Or outlet = 8 Then
-            Modif(CShort(7360), CShort(-1), 0)
+            Modif(7360S, -1S, 0)
         End If
         ' 7264 and 7296 escape the mark for outlet 4, or for outlet 6 at rating 2500.
         If outlet <> 4 And (outlet <> 6 Or rating <> 2500) Then
-            Modif(CShort(7264), CShort(-1), 0)
-            Modif(CShort(7296), CShort(-1), 0)
+            Modif(7264S, -1S, 0)
+            Modif(7296S, -1S, 0)
         End If
         ' Same rule as in KTA_Alims_. Even when it passes, the first busbar still marks 6304.
         If rating <> 2500 Or outlet <> 6 And outlet <> 7 And outlet <> 8 Or CurrentRun(1) <> "KTA" Then
-            Modif(CShort(7392), CShort(-1), 0)
-            Modif(CShort(7424), CShort(-1), 0)
-            Modif(CShort(8800), CShort(8723), 0)
-            Modif(CShort(8864), CShort(-1), 0)
-            Modif(CShort(6304), CShort(-1), 0)
+            Modif(7392S, -1S, 0)
+            Modif(7424S, -1S, 0)
+            Modif(8800S, 8723S, 0)
+            Modif(8864S, -1S, 0)
+            Modif(6304S, -1S, 0)
         ElseIf first_busbar Then
-            Modif(CShort(6304), CShort(-1), 0)
+            Modif(6304S, -1S, 0)
         End If
         If first_busbar Then
-            Modif(CShort(6848), CShort(-1), 0)
+            Modif(6848S, -1S, 0)
         End If
         If rating = 3200 And outlet = 6 And CurrentRun(1) = "KTA" And Not first_busbar Then
-            Modif(CShort(6144), CShort(-1), 0)
-            Modif(CShort(6656), 0, 1)
+            Modif(6144S, -1S, 0)
+            Modif(6656S, 0, 1)
         End If
         ' The two-layer ratings are KTA 5000 and KTC 6300, as in the 3D routines; KTC 5000 is not
         ' one of them.
         If rating = 6300 Or (rating = 5000 And CurrentRun(1) = "KTA") Then
-            Modif(CShort(6848), CShort(-1), 0)
-            Modif(CShort(6656), 0, 5)
-            Modif(CShort(6656), 0, 6)
-            Modif(CShort(8704), CShort(-1), 0)
+            Modif(6848S, -1S, 0)
+            Modif(6656S, 0, 5)
+            Modif(6656S, 0, 6)
+            Modif(8704S, -1S, 0)
         Else
-            Modif(CShort(7552), CShort(-1), 0)
+            Modif(7552S, -1S, 0)
         End If
         ' 7232 is marked for every rating.
-        Modif(CShort(7232), CShort(-1), 0)
+        Modif(7232S, -1S, 0)
         ' Each code drops by 2, which turns its low five bits from 5 to 3. KT__FinishRef_ turns ED
         ' into EP only for low bits 5.
         If external Then
-            Modif(CShort(6181), CShort(6179), 0)
-            Modif(CShort(6309), CShort(6307), 0)
-            Modif(CShort(6757), CShort(6755), 0)
-            Modif(CShort(6853), CShort(6851), 0)
+            Modif(6181S, 6179S, 0)
+            Modif(6309S, 6307S, 0)
+            Modif(6757S, 6755S, 0)
+            Modif(6853S, 6851S, 0)
         End If
     End Sub
 
@@ -407,13 +407,13 @@ Module Cat_KT
         Modif(KVar, 1, 15)
 
         If rating = 5000 Then
-            Modif(CShort(10816), 1100, 3)
-            Modif(CShort(10816), 1100, 6)
-            Modif(CShort(10784), 1100, 3)
-            Modif(CShort(10784), 1100, 6)
-            Modif(CShort(10880), CShort(2048), 13)
-            Modif(CShort(10848), CShort(2048), 13)
-            Modif(CShort(11264), CShort(-1), 0)
+            Modif(10816S, 1100, 3)
+            Modif(10816S, 1100, 6)
+            Modif(10784S, 1100, 3)
+            Modif(10784S, 1100, 6)
+            Modif(10880S, 2048S, 13)
+            Modif(10848S, 2048S, 13)
+            Modif(11264S, -1S, 0)
         End If
     End Sub
 
@@ -541,10 +541,10 @@ Module Cat_KT
     ''' Rows of 10 values.
     ''' </summary>
     Public Sub KTA_Accs_()
-        KVar = New Object() {&H5201S, 1411, 0, 0, "KT???YA3", "KT_jointplus", 0, 0, CShort(3), &H400S,
-            &H5201S, 1411, 0, 0, "KT???YA4_g", "KT_jointplus", 0, 0, CShort(-3), &H400S,
-            &H5202S, 1409, 0, 0, "KT???FJ3", "KT_jointplus", 0, 0, CShort(3), &H400S,
-            &H5202S, 1409, 0, 0, "KT???FJ4_g", "KT_jointplus", 0, 0, CShort(-3), &H400S,
+        KVar = New Object() {&H5201S, 1411, 0, 0, "KT???YA3", "KT_jointplus", 0, 0, 3S, &H400S,
+            &H5201S, 1411, 0, 0, "KT???YA4_g", "KT_jointplus", 0, 0, -3S, &H400S,
+            &H5202S, 1409, 0, 0, "KT???FJ3", "KT_jointplus", 0, 0, 3S, &H400S,
+            &H5202S, 1409, 0, 0, "KT???FJ4_g", "KT_jointplus", 0, 0, -3S, &H400S,
             &H5401S, 1413, 0, 0, "KTB0230BC01", "KT_cbl1250", 0, 1250, 0, 0,
             &H5401S, 1413, 0, 0, "KTB0350BC01", "KT_cbl2500", 1600, 2500, 0, 0,
             &H5401S, 1413, 0, 0, "KTB0510BC01", "KT_cbl4000", 3200, 4000, 0, 0,
@@ -572,10 +572,10 @@ Module Cat_KT
     ''' (KTA 1250 becomes 1600, 5000 becomes 6300), plus HT03 rows and more CF rows.
     ''' </summary>
     Public Sub KTC_Accs_()
-        KVar = New Object() {&H5201S, 1411, 0, 0, "KT???YA3", "KT_jointplus", 0, 0, CShort(3), &H400S,
-            &H5201S, 1411, 0, 0, "KT???YA4_g", "KT_jointplus", 0, 0, CShort(-3), &H400S,
-            &H5202S, 1409, 0, 0, "KT???FJ3", "KT_jointplus", 0, 0, CShort(3), &H400S,
-            &H5202S, 1409, 0, 0, "KT???FJ4_g", "KT_jointplus", 0, 0, CShort(-3), &H400S,
+        KVar = New Object() {&H5201S, 1411, 0, 0, "KT???YA3", "KT_jointplus", 0, 0, 3S, &H400S,
+            &H5201S, 1411, 0, 0, "KT???YA4_g", "KT_jointplus", 0, 0, -3S, &H400S,
+            &H5202S, 1409, 0, 0, "KT???FJ3", "KT_jointplus", 0, 0, 3S, &H400S,
+            &H5202S, 1409, 0, 0, "KT???FJ4_g", "KT_jointplus", 0, 0, -3S, &H400S,
             &H5401S, 1413, 0, 0, "KTB0230BC01", "KT_cbl1250", 0, 1600, 0, 0,
             &H5401S, 1413, 0, 0, "KTB0350BC01", "KT_cbl2500", 2000, 3200, 0, 0,
             &H5401S, 1413, 0, 0, "KTB0510BC01", "KT_cbl4000", 4000, 5000, 0, 0,
@@ -886,8 +886,8 @@ Module Cat_KT
             End If
         End If
 
-        ' A reciprocal part gets a trailing "G" only when CurrentRun(4) is 5.
-        If CurrentRun(4) = 5S And bReciprocal Then db = db & "G"
+        ' A reciprocal part gets a trailing "G" only when CurrentRun(4) is RALG.
+        If CurrentRun(4) = RALG And bReciprocal Then db = db & "G"
         KVar = db
         KVar2 = params
     End Sub
@@ -1160,7 +1160,7 @@ Module Cat_KT
     Public Sub KT__Straight3D_()
         Dim db As Object, value As Object, ret As Object
         Dim offset As Short, height As Short, restriction As Short, rating As Short, depth As Short, first_code As Short
-        Dim code As Short, total As Short, orig As Short, section As Short, ind As Short
+        Dim code As Short, total As Short, section As Short, subNo As Short, ind As Short
         Dim objet As String, run_type As String
         Dim canal(2) As Double
         Dim ent As AcadBlockReference
@@ -1212,18 +1212,18 @@ Module Cat_KT
             ind = 200
             FindParam(ind, db, value, ret)
             total = value
-            orig = code And &H7E00S
-            section = code And &H1FS
+            section = code And &H7E00S
+            subNo = code And &H1FS
             ' And binds tighter than Or. Every section but &H1C00 gets a plain profile, as does
             ' &H1C00 with sub-type &H180 and any last node. Other &H1C00 codes get a centre block
             ' with a profile on each side.
-            If orig <> &H1C00S Or orig = &H1C00S And (code And &H1E0S) = &H180S Or bLastNode Then
+            If section <> &H1C00S Or section = &H1C00S And (code And &H1E0S) = &H180S Or bLastNode Then
                 If bLastNode Then objet = "AJ" Else objet = ""
                 bExternal = False
                 ' Low bits 5 always use end pieces; 6 and 7 use them only at step 2. The first and
                 ' last 185 - offset are drawn as "E0", e.g. total 3000 and offset 40 give 145 +
                 ' 2630 + 145 = 2920 = total - 2 * offset.
-                If (section = 5 Or section = 7 Or section = 6) AndAlso (GetProp(CurrentRun(0), "KT_ED_STEP", value) And value = 2 Or section = 5) Then
+                If (subNo = 5 Or subNo = 7 Or subNo = 6) AndAlso (GetProp(CurrentRun(0), "KT_ED_STEP", value) And value = 2 Or subNo = 5) Then
                     bExternal = True
                     restriction = 185 - offset 'distance du 1er cm
                     InsertProfile(restriction, odd, "E0")
@@ -1297,7 +1297,7 @@ Module Cat_KT
             ' Plug positions are (left, right) pairs placed at minus that distance along X; a 0
             ' leaves that side empty. E.g. a &H1800 length of 4000 at step 0 gets plugs at 1000,
             ' 2000 and 3000 on the left only.
-            If orig = &H1800S Or orig = &H1A00S Or orig = &H2200S Then 'centre/boucle/telescopage
+            If section = &H1800S Or section = &H1A00S Or section = &H2200S Then 'centre/boucle/telescopage
                 If (code And &H1E0S) = &H40S Then
                     If total = 4000 Then
                         value = New Object() {total - 500, 0, total - 2500, 0}
@@ -1309,21 +1309,21 @@ Module Cat_KT
                     If GetProp(CurrentRun(0), "KT_ED_STEP", value) Then
                         rep = value = 0
                     End If
-                    If total = 4000 And orig <> &H1A00S Then
-                        If rep Or orig = &H2200S Then
+                    If total = 4000 And section <> &H1A00S Then
+                        If rep Or section = &H2200S Then
                             value = New Object() {1000, 0, 2000, 0, 3000, 0}
                         Else
                             value = New Object() {total - 450, 0, total - 1330, 0, total - 2210, 0}
                         End If
                         If (code And &H1E0S) = &HA0S Then
-                            If orig = &H2200S Then
+                            If section = &H2200S Then
                                 value = New Object() {total - 400, 0, total - 1200, 0, total - 2000, 0, total - 2800, 0}
                             ElseIf Not rep Then
                                 value = New Object() {total - 450, 0, total - 1330, 0, total - 2210, 0, total - 3090, 0}
                             End If
                         End If
                     Else
-                        If total = 2000 And orig = &H2200S Then
+                        If total = 2000 And section = &H2200S Then
                             value = New Object() {total - 400, 0, total - 1200, 0}
                         Else
                             value = New Object() {total - 400, 0, total - 900, 0, total - 1400, 0}
@@ -1331,11 +1331,11 @@ Module Cat_KT
                         ' Outside step 0, &H1800 and &H1A00 lengths use the 450/950/1450 pattern.
                         ' &HC0 with length 2000 or 2500 to 3500 gets a single plug, and &H1A00
                         ' from 2500 to 3000 gets two. Other 2000 lengths keep 400/900/1400.
-                        If Not rep And (orig = &H1800S Or orig = &H1A00S) Then
+                        If Not rep And (section = &H1800S Or section = &H1A00S) Then
                             If (code And &H1E0S) = &HC0S And (total = 2000 Or total >= 2500 And total <= 3500) Then
                                 value = New Object() {total - 450, 0}
                             ElseIf total <> 2000 Then
-                                If orig = &H1A00S And total >= 2500 And total <= 3000 Then
+                                If section = &H1A00S And total >= 2500 And total <= 3000 Then
                                     value = New Object() {total - 450, 0, total - 950, 0}
                                 Else
                                     value = New Object() {total - 450, 0, total - 950, 0, total - 1450, 0}
@@ -1353,7 +1353,7 @@ Module Cat_KT
                     objet = "KT_plug"
                     bShift = True
                 End If
-                If orig = &H2200S Then
+                If section = &H2200S Then
                     objet = "KT_plugKH"
                     bShift = False
                 End If
@@ -1413,7 +1413,7 @@ Module Cat_KT
             depth = 2
             ' Layer 2 of a &H1800 or &H1A00 length is drawn with code 5639. Its section, &H1600,
             ' gets no plugs.
-            If orig = &H1800S Or orig = &H1A00S Then db(0) = 5639S
+            If section = &H1800S Or section = &H1A00S Then db(0) = 5639S
         Loop
         UCS("TRANSZ", 188, Nothing, Nothing)
         CurrentRun(2) = rating
@@ -1427,12 +1427,12 @@ Module Cat_KT
     ''' 1188, then 1000.
     ''' </summary>
     Public Sub KT__Elbow3D_()
-        Dim total As Short, orientation As Short, value As Object, depth As Short
-        Dim db As Object, distance As Short, rating As Short
+        Dim retract As Short, height As Short, value As Object, depth As Short
+        Dim db As Object, section As Short, rating As Short
         Dim cmd As String, ptet As Object, ptbef As Object, ptaft As Object
 
         db = KVar
-        distance = db(0) And &H7E00S
+        section = db(0) And &H7E00S
         rating = CurrentRun(2)
         If CurrentRun(1) = "KTA" And rating = 5000 Then
             CurrentRun(2) = 2500
@@ -1449,35 +1449,35 @@ Module Cat_KT
             KT_ajust_L123(db, 188)
         End If
         Do While True
-            KT_Begin3D(total, orientation, True, depth)
+            KT_Begin3D(retract, height, True, depth)
             ' &H2C00 has a second leg. The PUSH keeps the start, so after the POP the second leg
             ' is drawn from the same origin.
-            If distance = &H2C00S Then
+            If section = &H2C00S Then
                 cmd = "PUSH"
                 ptet = Nothing : ptaft = Nothing : ptbef = Nothing
                 UCS(cmd, ptet, ptaft, ptbef)
             End If
-            value = GetPathFromParams(db, total, total, 1)
+            value = GetPathFromParams(db, retract, retract, 1)
             InsertProfile(value, False, "")
             cmd = "TRANSX"
-            ptaft = total
+            ptaft = retract
             ptet = Nothing
             ptbef = Nothing
             UCS(cmd, ptaft, ptet, ptbef)
-            total = ptaft
+            retract = ptaft
             KT_End3D(depth)
-            If distance = &H2C00S Then
+            If section = &H2C00S Then
                 cmd = "POP"
                 ptet = Nothing : ptaft = Nothing : ptbef = Nothing
                 UCS(cmd, ptet, ptaft, ptbef)
-                value = GetPathFromParams(db, total, total, 2)
+                value = GetPathFromParams(db, retract, retract, 2)
                 InsertProfile(value, False, "")
                 cmd = "TRANSX"
-                ptaft = total
+                ptaft = retract
                 ptet = Nothing
                 ptbef = Nothing
                 UCS(cmd, ptaft, ptet, ptbef)
-                total = ptaft
+                retract = ptaft
                 KT_End3D(depth)
             End If
             If depth <= 0 Then Exit Sub
@@ -1508,66 +1508,66 @@ Module Cat_KT
     ''' opposite signs; all other codes are left untouched.
     ''' </summary>
     Private Sub KT_ajust_L123(ByRef params As Object, ajust As Short)
-        Dim elbow As Short, dout As Short, value As Short
-        elbow = params(0) And &H7E00S : dout = params(0) And &H1E0S
+        Dim elbow As Short, variantBits As Short, l1 As Short
+        elbow = params(0) And &H7E00S : variantBits = params(0) And &H1E0S
         If elbow = &H2A00S Or elbow = &H2E00S Or elbow = &H3000S Or elbow = &H400S Then
-            Dim a As Object, b As Object, distance As Short, o As Short
-            If FindParam(200S, params, a, b) Then value = a
-            If FindParam(201S, params, a, b) Then distance = a
-            If FindParam(202S, params, a, b) Then o = a
+            Dim a As Object, b As Object, l2 As Short, l3 As Short
+            If FindParam(200S, params, a, b) Then l1 = a
+            If FindParam(201S, params, a, b) Then l2 = a
+            If FindParam(202S, params, a, b) Then l3 = a
             If elbow = &H400S Then 'Arret
                 'dim1
-                If dout = &HA0S Then ' 1er arrêt 
-                    value = value - ajust
-                    distance = distance - ajust
+                If variantBits = &HA0S Then ' 1er arrêt 
+                    l1 = l1 - ajust
+                    l2 = l2 - ajust
                 End If
-                If dout = &HC0S Then ' 2ème arrêt
-                    value = value + ajust
-                    distance = distance + ajust
+                If variantBits = &HC0S Then ' 2ème arrêt
+                    l1 = l1 + ajust
+                    l2 = l2 + ajust
                 End If
             ElseIf elbow = &H2A00S Or elbow = &H2E00S Then
                 'angles
-                If dout = &H60S Then
-                    value = value - ajust
+                If variantBits = &H60S Then
+                    l1 = l1 - ajust
                     If elbow = &H2A00S Then
-                        distance = distance - ajust
+                        l2 = l2 - ajust
                     Else
-                        o = o + ajust
+                        l3 = l3 + ajust
                     End If
                 End If
-                If dout = &H80S Then
-                    value = value + ajust
+                If variantBits = &H80S Then
+                    l1 = l1 + ajust
                     If elbow = &H2A00S Then
-                        distance = distance + ajust
+                        l2 = l2 + ajust
                     Else
-                        o = o - ajust
+                        l3 = l3 - ajust
                     End If
                 End If
             ElseIf elbow = &H3000S Then
                 'shunt
-                If dout = &HA0S Or dout = &HE0S Then
-                    distance = distance - ajust
-                    o = o - ajust
+                If variantBits = &HA0S Or variantBits = &HE0S Then
+                    l2 = l2 - ajust
+                    l3 = l3 - ajust
                 End If
-                If dout = &HC0S Or dout = &H100S Then
-                    distance = distance + ajust
-                    o = o + ajust
+                If variantBits = &HC0S Or variantBits = &H100S Then
+                    l2 = l2 + ajust
+                    l3 = l3 + ajust
                 End If
-                If dout = &H120S Or dout = &H140S Then
-                    value = value - ajust
-                    distance = distance - ajust
+                If variantBits = &H120S Or variantBits = &H140S Then
+                    l1 = l1 - ajust
+                    l2 = l2 - ajust
                 End If
-                If dout = &H160S Or dout = &H180S Then
-                    value = value + ajust
-                    distance = distance + ajust
+                If variantBits = &H160S Or variantBits = &H180S Then
+                    l1 = l1 + ajust
+                    l2 = l2 + ajust
                 End If
             End If
             'rewrite params
-            UpdateParam(200S, params, value, 0)
-            UpdateParam(201S, params, distance, 0)
+            UpdateParam(200S, params, l1, 0)
+            UpdateParam(201S, params, l2, 0)
             ' Parameters 200 and 201 are written back in every case, as ±ajust when they were
             ' absent. 202 is written only when the result is above 0.
-            If o > 0 Then UpdateParam(202S, params, o, 0)
+            If l3 > 0 Then UpdateParam(202S, params, l3, 0)
         End If
     End Sub
 
@@ -1580,8 +1580,8 @@ Module Cat_KT
         Dim db_t As Object, value As Object, ret As Object, objet As String
         Dim bars(2) As Short, bars_d() As Short, canal(2) As Double
         Dim section As Short, barre As Short, dout As Short, outlet As Short, rating As Short, rating0 As Short, depth As Short
-        Dim retract As Short, height As Short, external As Short, external_y As Short, y As Short, y0 As Short, ind As Short
-        Dim ent As AcadBlockReference, bCU As Boolean, flip As Boolean
+        Dim retract As Short, height As Short, leg1 As Short, leg2 As Short, y As Short, y0 As Short, ind As Short
+        Dim ent As AcadBlockReference, bPushed As Boolean, flip As Boolean
         db_t = KVar
         section = db_t(0) And &H7E00S : barre = db_t(0) And &H1E0S : dout = db_t(0) And &H1FS
         outlet = CurrentRun(3) : rating0 = CurrentRun(2)
@@ -1690,15 +1690,15 @@ Module Cat_KT
                 Case Else
                     Exit Sub
             End Select
-            bCU = False
+            bPushed = False
             ind = 200
-            If FindParam(ind, db_t, value, ret) Then external = value Else external = 0
+            If FindParam(ind, db_t, value, ret) Then leg1 = value Else leg1 = 0
             ind = 201
-            If FindParam(ind, db_t, value, ret) Then external_y = value Else external_y = 0
-            ' bCU records an open PUSH. The POP at the end of the loop body closes it, so each
+            If FindParam(ind, db_t, value, ret) Then leg2 = value Else leg2 = 0
+            ' bPushed records an open PUSH. The POP at the end of the loop body closes it, so each
             ' branch that pushes sets it.
             If dout <> 1 Then
-                If external > 0 Then
+                If leg1 > 0 Then
                     KT_Begin3D(retract, height, True, depth)
                     If section = &H600S Then y = 0 Else y = bars(0)
                     If section = &H600S And barre = &HE0S Then y = 20
@@ -1714,10 +1714,10 @@ Module Cat_KT
                     If depth = 1 Then UCS("TRANSZ", 188, Nothing, Nothing)
                 End If
             Else
-                If external > 0 Then
-                    If section <> &H200S And section <> &H400S Then UCS("TRANSX", -external, Nothing, Nothing)
-                    UCS("PUSH+TRANSX", external, Nothing, Nothing)
-                    If external_y > 0 Then
+                If leg1 > 0 Then
+                    If section <> &H200S And section <> &H400S Then UCS("TRANSX", -leg1, Nothing, Nothing)
+                    UCS("PUSH+TRANSX", leg1, Nothing, Nothing)
+                    If leg2 > 0 Then
                         Select Case barre
                             Case &H60S, &HE0S
                                 UCS("ROTZ", Nothing, 90, Nothing)
@@ -1728,12 +1728,12 @@ Module Cat_KT
                             Case &HA0S, &H120S
                                 UCS("ROTY", Nothing, 90, Nothing)
                         End Select
-                        UCS("TRANSX", external_y, Nothing, Nothing)
+                        UCS("TRANSX", leg2, Nothing, Nothing)
                     End If
                     UCS("ROTZ", Nothing, 180, 0)
                     KT_Begin3D(retract, height, False, depth)
                     UCS("POPUSH", Nothing, Nothing, Nothing)
-                    bCU = True
+                    bPushed = True
                     UCS("PUSH", Nothing, Nothing, Nothing)
                     If section = &H600S Then y = 0 Else y = bars(0)
                     If section = &H600S And barre = &HE0S Then y = 20
@@ -1744,7 +1744,7 @@ Module Cat_KT
                     UCS("POP", Nothing, Nothing, Nothing)
                 ElseIf depth = 0 Or depth = 1 Then
                     UCS("PUSH", Nothing, Nothing, Nothing)
-                    bCU = True
+                    bPushed = True
                     If depth = 1 Then UCS("TRANSZ", -188, Nothing, Nothing)
                     Insert("devsnap2", GaltaZo.PT000, 30, 0)
                     If depth = 1 Then UCS("TRANSZ", 188, Nothing, Nothing)
@@ -1755,9 +1755,9 @@ Module Cat_KT
                 If dout = 2 Then UCS("PUSH+ROTX", Nothing, 180, Nothing)
                 If section = &H600S Then
                     y = 4
-                    If Not bCU Then
+                    If Not bPushed Then
                         UCS("PUSH", Nothing, Nothing, Nothing)
-                        bCU = True
+                        bPushed = True
                     End If
                     Select Case barre
                         Case &H60S, &H80S
@@ -1887,7 +1887,7 @@ Module Cat_KT
                     Insert(objet, canal, 50, 0)
                 End If
             End If
-            If bCU Then
+            If bPushed Then
                 UCS("POP", Nothing, Nothing, Nothing)
             End If
             If depth <= 0 Then Exit Sub
@@ -1910,32 +1910,32 @@ Module Cat_KT
     ''' </summary>
     Public Sub KT__Insert3D_()
         ' KVar: ref
-        Dim outlet As Short, dimension As Short, db As Object, rating As Short
+        Dim section As Short, depth As Short, db As Object, rating As Short
         db = KVar
-        outlet = db(0) And &H7E00S
+        section = db(0) And &H7E00S
         rating = CurrentRun(2)
 
         If CurrentRun(1) = "KTA" And rating = 5000 Then
             CurrentRun(2) = 2500
-            dimension = 1
+            depth = 1
         End If
         If CurrentRun(1) = "KTC" And rating = 6300 Then
             CurrentRun(2) = 3200
-            dimension = 1
+            depth = 1
         End If
         Dim ptet As String, a As Object, b As Object, c As Object
-        If dimension > 0 Then
-            If outlet = &H5200S Or outlet = &H5800S Then
+        If depth > 0 Then
+            If section = &H5200S Or section = &H5800S Then
                 ptet = "PUSH+TRANSZ"
                 a = 188 : b = Nothing : c = Nothing
                 UCS(ptet, a, b, c)
             Else
-                dimension = 2
+                depth = 2
             End If
         End If
         Call Insert3D()
-        If dimension > 0 Then
-            If dimension = 1 Then
+        If depth > 0 Then
+            If depth = 1 Then
                 ptet = "POP"
                 c = Nothing : b = Nothing : a = Nothing
                 UCS(ptet, c, b, a)
@@ -1966,8 +1966,8 @@ Module Cat_KT
     ''' </summary>
     Public Sub KT__FinishDev_()
         Dim a As Object, pt As Object, temp As Object, udev As Object
-        Dim code As Short, section As Short, depth As Short
-        Dim total_y As Short, section_y As Short, barre_y As Short
+        Dim code As Short, section As Short, dist As Short
+        Dim l1 As Short, l2 As Short, l3 As Short
         Dim fix_v As String, fix_h As String
         Dim bOuter As Boolean
         Dim ind As Short
@@ -1984,71 +1984,71 @@ Module Cat_KT
         End If
         If (CurrentRun(1) = "KTA" And CurrentRun(2) = 5000) Or (CurrentRun(1) = "KTC" And CurrentRun(2) = 6300) Then
             ind = 200
-            If FindParam(ind, a, pt, temp) Then total_y = pt
+            If FindParam(ind, a, pt, temp) Then l1 = pt
             ind = 201
-            If FindParam(ind, a, pt, temp) Then section_y = pt
+            If FindParam(ind, a, pt, temp) Then l2 = pt
             ind = 202
-            If FindParam(ind, a, pt, temp) Then barre_y = pt
-            depth = 0
-            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And total_y >= 2000) Then
-                depth = 320
+            If FindParam(ind, a, pt, temp) Then l3 = pt
+            dist = 0
+            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And l1 >= 2000) Then
+                dist = 320
             End If
-            If ((section = &H2A00S Or section = &H2E00S Or section = &H3000S) And total_y >= 450) Then
-                depth = 320
+            If ((section = &H2A00S Or section = &H2E00S Or section = &H3000S) And l1 >= 450) Then
+                dist = 320
             End If
-            If ((section = &H200S Or section = &H400S) And (a(0) And &H1FS) = &H2S And total_y >= 450) Then
-                depth = 320
+            If ((section = &H200S Or section = &H400S) And (a(0) And &H1FS) = &H2S And l1 >= 450) Then
+                dist = 320
             End If
 
-            If depth > 0 Then
-                UCS("PUSH+TRANSX", depth, Nothing, Nothing)
+            If dist > 0 Then
+                UCS("PUSH+TRANSX", dist, Nothing, Nothing)
                 code = &H5A01S : udev = New Object() {code}
                 ' A support is inserted only when FindUdev returns 0.
                 If FindUdev(code, udev) = 0 Then InsertDev3D(udev, bOuter)
                 UCS("POP", Nothing, Nothing, Nothing)
             End If
 
-            depth = 0
-            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And total_y >= 2000) Then
-                depth = 320
+            dist = 0
+            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And l1 >= 2000) Then
+                dist = 320
             End If
-            If (section = &H2A00S And section_y >= 450 Or (section = &H2E00S Or section = &H3000S) And barre_y >= 450) Then
-                depth = 320
+            If (section = &H2A00S And l2 >= 450 Or (section = &H2E00S Or section = &H3000S) And l3 >= 450) Then
+                dist = 320
             End If
-            If (section = &H400S And (a(0) And &H1FS) = &H1S And section_y >= 450) Then
-                depth = 320
+            If (section = &H400S And (a(0) And &H1FS) = &H1S And l2 >= 450) Then
+                dist = 320
             End If
-            If (section = &H200S And (a(0) And &H1FS) = &H1S And total_y >= 450) Then
-                depth = 320
+            If (section = &H200S And (a(0) And &H1FS) = &H1S And l1 >= 450) Then
+                dist = 320
             End If
-            If depth > 0 Then
+            If dist > 0 Then
                 UCS("PUSH", Nothing, Nothing, Nothing)
                 ind = 0
-                pt = GetPathFromParams(a, ind, depth, 1)
+                pt = GetPathFromParams(a, ind, dist, 1)
                 UCSProfile(pt)
                 code = &H5A01S : udev = New Object() {code}
                 If FindUdev(code, udev) = 0 Then InsertDev3D(udev, bOuter)
                 UCS("POP", Nothing, Nothing, Nothing)
             End If
-            depth = 0
-            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And (total_y = 4000 Or (total_y >= 1000 And total_y < 2000))) Then
-                depth = total_y / 2
+            dist = 0
+            If ((section = &H1600S Or section = &H1800S Or section = &H1A00S) And (l1 = 4000 Or (l1 >= 1000 And l1 < 2000))) Then
+                dist = l1 / 2
             End If
             ' A short &H2E00 takes half of parameter 201 plus 60, e.g. 500 gives 310. &H3000 takes
             ' parameter 201 minus 248, or 248 when parameter 200 is under 450.
-            If (section = &H2E00S And total_y < 450 And section_y >= 360) Then
-                depth = section_y / 2 + 60
+            If (section = &H2E00S And l1 < 450 And l2 >= 360) Then
+                dist = l2 / 2 + 60
             End If
-            If (section = &H3000S And total_y >= 450) Then
-                depth = section_y - 248
+            If (section = &H3000S And l1 >= 450) Then
+                dist = l2 - 248
             End If
-            If (section = &H3000S And total_y < 450) Then
-                depth = 248
+            If (section = &H3000S And l1 < 450) Then
+                dist = 248
             End If
-            If (depth > 0) Then
+            If (dist > 0) Then
                 UCS("PUSH", Nothing, Nothing, Nothing)
                 ind = 0
-                pt = GetPathFromParams(a, ind, depth, 0)
+                pt = GetPathFromParams(a, ind, dist, 0)
                 UCSProfile(pt)
                 code = &H5A01S : udev = New Object() {code}
                 If FindUdev(code, udev) = 0 Then InsertDev3D(udev, bOuter)
@@ -2076,12 +2076,12 @@ Module Cat_KT
     Public Sub KT__Supports_()
         ' Every name on this line is a String. objet_t stays Nothing, which & treats as empty,
         ' unless the run is at step 2.
-        Dim a, b, c, c2, objet, objet_t, basse As String
+        Dim a, family, c, c2, objet, objet_t, basse As String
         Dim barre As Short, hauteur As Short, largeur As Short, profil As Short, profil_h As Short
         Dim prof_y As Short, arc As Short, barre_d As Short, depth As Short, barre_e As Short
         Dim offset As Short, test As Short
         Dim ED_STEP As Object, verticale As Boolean, bStep2 As Boolean
-        b = Mid(KVar(0), 8, 2)
+        family = Mid(KVar(0), 8, 2)
         barre = KVar(1) : c = KVar(2) : hauteur = KVar(3) : c2 = KVar(4) : largeur = KVar(5)
         profil = KVar(6) : profil_h = KVar(7) : prof_y = KVar(8) : arc = KVar(9) : barre_d = KVar(10) : depth = KVar(11)
         barre_e = KVar(13)
@@ -2091,16 +2091,16 @@ Module Cat_KT
         ' An item counts as vertical when the absolute depth is 45 or more.
         verticale = Math.Abs(depth) >= 45
         a = "+UDLR"
-        If (b = "ET" Or b = "FT" Or b = "ED" Or b = "EP" Or b = "EH" Or b = "EB" Or b = "TN" Or b = "TP") And barre > 0 Then
+        If (family = "ET" Or family = "FT" Or family = "ED" Or family = "EP" Or family = "EH" Or family = "EB" Or family = "TN" Or family = "TP") And barre > 0 Then
             If Math.Abs(prof_y) < 10 Then
-                If b = "ED" Or b = "EP" Or b = "EB" Or b = "EH" Then
+                If family = "ED" Or family = "EP" Or family = "EB" Or family = "EH" Then
                     If Math.Abs(depth) >= 45 Then
                         a = "+ Dlr"
                     Else
                         a = "+ DLR"
                     End If
                 End If
-                If b = "EP" Or bStep2 And (b = "ET" Or b = "FT") Then
+                If family = "EP" Or bStep2 And (family = "ET" Or family = "FT") Then
                     ' Width and height get 16 and 30 added, e.g. 140 and 204 give "W0156H0234".
                     a = "W" & Format(profil + 16, "0000") & "H" & Format(profil_h + 30, "0000") & a
                     If verticale = False And barre_e > 0 Then a = a & objet_t
@@ -2126,7 +2126,7 @@ Module Cat_KT
                         objet = "S0300" & a & "S" & Format(barre / 2, "0000") & a & "S" & Format(barre - 300, "0000") & a
                     End If
                 End If
-            ElseIf Left(b, 1) = "E" And barre >= 2000 Then
+            ElseIf Left(family, 1) = "E" And barre >= 2000 Then
                 ' A sloped E length of 2000 or more gets one support, at barre - 700 when prof_y
                 ' is positive, else at 700.
                 If prof_y > 0 Then
@@ -2137,16 +2137,16 @@ Module Cat_KT
                 objet = "S" & Format(largeur, "0000") & a
             End If
         End If
-        If (b = "SL" Or b = "PL" Or b = "RL") And barre > 0 AndAlso Math.Abs(prof_y) < 10 Then
+        If (family = "SL" Or family = "PL" Or family = "RL") And barre > 0 AndAlso Math.Abs(prof_y) < 10 Then
             a = "+ Dlr"
             objet = "Bcwh R0090R0090S0350" & a & "Bcwh S0350" & a
         End If
-        If b = "DB" And barre > 0 AndAlso Math.Abs(prof_y) < 10 Then
+        If family = "DB" And barre > 0 AndAlso Math.Abs(prof_y) < 10 Then
             objet = "Bcwh R0090R0090S0200" & a
         End If
-        If (b = "LP" Or b = "FP" Or b = "LC" Or b = "FC") And barre > 0 And hauteur > 0 Then
+        If (family = "LP" Or family = "FP" Or family = "LC" Or family = "FC") And barre > 0 And hauteur > 0 Then
             If Math.Abs(prof_y) < 10 And Math.Abs(arc) < 10 Then
-                If b = "LP" Or b = "FP" Then
+                If family = "LP" Or family = "FP" Then
                     ' offset and test are the lengths past half the profile, e.g. length 800 and
                     ' profile 140 give offset 730 and a support at 630.
                     offset = barre - profil / 2
@@ -2184,7 +2184,7 @@ Module Cat_KT
                         objet = objet & "S" & Format(barre, "0000") & c & "S" & Format(hauteur - 300, "0000") & a & objet_t
                     End If
                 End If
-            ElseIf (b = "LP" Or b = "FP") Then
+            ElseIf (family = "LP" Or family = "FP") Then
                 offset = barre - profil / 2
                 test = hauteur - profil / 2
                 If arc <= -10 Then
@@ -2243,7 +2243,7 @@ Module Cat_KT
                 End If
             End If
         End If
-        If b = "TC" And barre > 0 And hauteur > 0 And largeur > 0 Then
+        If family = "TC" And barre > 0 And hauteur > 0 And largeur > 0 Then
             objet = "S" & Format(barre, "0000")
             If Math.Abs(prof_y) < 10 And Math.Abs(arc) < 10 Then
                 If Left(c, 1) = "U" Then
@@ -2261,7 +2261,7 @@ Module Cat_KT
                 If arc > 0 Then objet = objet & objet_t
             End If
         End If
-        If (b = "ZP" Or b = "ZC" Or b = "CP") And barre > 0 And hauteur > 0 And largeur > 0 Then
+        If (family = "ZP" Or family = "ZC" Or family = "CP") And barre > 0 And hauteur > 0 And largeur > 0 Then
             objet = "S" & Format(barre, "0000")
             If Math.Abs(arc) >= 10 Or prof_y <= -10 Or barre_d >= 10 Then
                 If arc <= -10 Or (arc < 10 And barre_d >= 10) Then
@@ -2285,9 +2285,9 @@ Module Cat_KT
             Else
                 objet = objet & c & "S" & Format(hauteur / 2, "0000")
                 test = hauteur
-                If b = "ZP" Then
+                If family = "ZP" Then
                     test = test - profil
-                ElseIf b = "ZC" Then
+                ElseIf family = "ZC" Then
                     test = test - profil_h
                 Else
                     test = test - (profil + profil_h) / 2
@@ -2304,7 +2304,7 @@ Module Cat_KT
                 End If
             End If
         End If
-        If b = "ER" And barre > 0 Then
+        If family = "ER" And barre > 0 Then
             ' largeur is reused for the eleventh character of the reference; values 3 to 6 take
             ' the direction-based layouts.
             largeur = Val(Mid(KVar(0), 11, 1))
@@ -2349,7 +2349,7 @@ Module Cat_KT
                 End If
             End If
         End If
-        If b = "EL" And barre > 0 Then
+        If family = "EL" And barre > 0 Then
             ' largeur is reused for the eleventh character; 1 and 2, or 3 and 4, pick the two
             ' fixed layouts.
             largeur = Val(Mid(KVar(0), 11, 1))
@@ -2375,20 +2375,20 @@ Module Cat_KT
     ''' get fixed values. Anything else gives an empty string.
     ''' </summary>
     Public Sub KT__StdDims_()
-        Dim db As String, a As String, b As String, outlet As String, objet As String, size As Short
+        Dim db As String, a As String, b As String, lengthCode As String, objet As String, size As Short
         db = KVar
         KVar = ""
         objet = ""
         a = Mid(db, 1, 3)
         b = Mid(db, 8, 2)
-        outlet = Mid(db, 11, 2)
+        lengthCode = Mid(db, 11, 2)
         If (a = "KTA" Or a = "KTC") And b <> "" Then
             If b = "ET" Or b = "FT" Or b = "ED" Or b = "EB" Or b = "EH" Then
                 ' And binds tighter than Or, so length code 15 counts only for ED.
-                If outlet = "40" Or outlet = "20" Or outlet = "15" And b = "ED" Then
-                    objet = "l=" & outlet & "00"
+                If lengthCode = "40" Or lengthCode = "20" Or lengthCode = "15" And b = "ED" Then
+                    objet = "l=" & lengthCode & "00"
                 End If
-            ElseIf (b = "LC" Or b = "FC" Or b = "LP" Or b = "FP") And Mid(outlet, 1, 1) = "A" Or b = "TC" Then
+            ElseIf (b = "LC" Or b = "FC" Or b = "LP" Or b = "FP") And Mid(lengthCode, 1, 1) = "A" Or b = "TC" Then
                 If Mid(b, 2, 1) = "P" Then
                     size = 300
                 Else
@@ -2419,7 +2419,7 @@ Module Cat_KT
                     objet = "a=" & CStr(size) & ",b=" & CStr(size)
                     If b = "TC" Then objet = objet & ",c=" & CStr(size)
                 End If
-            ElseIf (b = "ER" And Mid(outlet, 1, 1) = "1") Or (b = "EL" And Mid(outlet, 1, 1) = "5") Then
+            ElseIf (b = "ER" And Mid(lengthCode, 1, 1) = "1") Or (b = "EL" And Mid(lengthCode, 1, 1) = "5") Then
                 objet = "a=235"
                 If b = "ER" Then
                     objet = objet & ",j=115,k=115"
