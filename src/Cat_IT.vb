@@ -17,18 +17,18 @@ Module Cat_IT
 
     '=====================================================================================
     Sub ITC_Polarities_()
-        Dim K As Short
-        ' KVar must be read before it is overwritten with the result; a non-Short input leaves K
+        Dim rating As Short
+        ' KVar must be read before it is overwritten with the result; a non-Short input leaves rating
         ' at 0, so no 630 change is made.
-        If VarType(KVar) = VariantType.Short Then K = KVar
-        KVar = New Object() {4S, 5S}
-        ' For the 630 profile the first polarity entry (4) becomes -1.
-        If K = 630 Then KVar(0) = -1S
+        If VarType(KVar) = VariantType.Short Then rating = KVar
+        KVar = New Object() {TRINPE, TRIN2PE}
+        ' For the 630 profile the first polarity entry (4) becomes GRAYED.
+        If rating = 630 Then KVar(0) = GRAYED
     End Sub
 
     '=====================================================================================
     Sub ITC_Options_()
-        KVar = New Object() {2S}
+        KVar = New Object() {IP42}
     End Sub
 
     '=====================================================================================
@@ -58,10 +58,10 @@ Module Cat_IT
 
     '=====================================================================================
     Sub ITC_Alims_()
-        Dim P As Short
+        Dim rating As Short
 
         ' The profile rating must be taken from KVar before the table replaces it.
-        If VarType(KVar) = VariantType.Short Then P = KVar
+        If VarType(KVar) = VariantType.Short Then rating = KVar
 
         ' Ten records of 12 fields each, matching the 12 passed to Modif.
         KVar = New Object() {1237, 2049S, 270, 0, 0, 0, 0, 0, 0, 0, 0, 1S,
@@ -77,7 +77,7 @@ Module Cat_IT
 
         Modif(KVar, 1, 12)
 
-        If P = 630 Then
+        If rating = 630 Then
             Modif(4992S, -1S, 0)
         End If
         'oY entre-X dentro do rele' para entrada horizontal:
@@ -92,9 +92,9 @@ Module Cat_IT
 
     '=====================================================================================
     Sub ITC_DirChgs_()
-        Dim K As Short
+        Dim rating As Short
 
-        If VarType(KVar) = VariantType.Short Then K = KVar
+        If VarType(KVar) = VariantType.Short Then rating = KVar
 
         ' Four records of 15 fields; the 1112 records carry a third 280 leg and the 1111 records
         ' two.
@@ -103,7 +103,7 @@ Module Cat_IT
                 1112, 11339S, 280, 0, 0, 280, 0, 0, 280, 0, 0, 0, 0, 0, 1S,
                 1112, 11308S, 280, 0, 0, 280, 0, 0, 280, 0, 0, 0, 0, 0, 1S}
         Modif(KVar, 1, 15)
-        If K < 630 Then Modif(11264S, -1S, 0)
+        If rating < 630 Then Modif(11264S, -1S, 0)
         'oscala em falta:
         Modif(11264S, -1S, 0)
     End Sub
@@ -149,12 +149,12 @@ Module Cat_IT
     '=====================================================================================
     Sub ITC_Accs_()
         KVar = New Object() {20993S, 1411, 0, 0, "ITSC???S??JKE", "IT_joint", 0, 0, 0, 1024S}
-        ' Field 5 is the block name. It is changed to IT_joint20 when CurrentRun(4) is not 2, the
+        ' Field 5 is the block name. It is changed to IT_joint20 when CurrentRun(4) is not IP42, the
         ' same test that gives height 20 in IT__FinishRef_.
         Modif(KVar, 0, 10)
         'oMudanca provisoria usando IT_joint20 ate' ao desenvolvimento
         'oconjunto final de acessorios multibitola:
-        If CurrentRun(4) <> 2 Then Modif(20993S, "IT_joint20", 5)
+        If CurrentRun(4) <> IP42 Then Modif(20993S, "IT_joint20", 5)
 
     End Sub
 
@@ -192,27 +192,27 @@ Module Cat_IT
         'na insercao do rele para que o H possa ser trocado por B.
 
         Dim Ref0, Tx As String
-        Dim Libr, Reg, Idx As Object
-        Dim Amp, Pol, Cabos1, Sbar1, Sbar2 As Short
+        Dim params, value, extra As Object
+        Dim length, Pol, Cabos1, Sbar1, stock As Short
 
         ' KVar carries the template in and the finished code out. KVar2 holds the parameter list
         ' searched by FindParam and is set back to it at the end.
         Ref0 = KVar
-        Libr = KVar2
+        params = KVar2
         KVar = ""
 
         Cabos1 = CurrentRun(2)
         Pol = CurrentRun(3)
 
-        If GetProp(CurrentRun(0), "STOCK", Reg) Then
-            Sbar2 = Reg
+        If GetProp(CurrentRun(0), "STOCK", value) Then
+            stock = value
         Else
-            Sbar2 = 0
+            stock = 0
         End If
 
         Tx = Mid(Ref0, 5, 2)
         'oTratar do rating (so' tem significado nos casos do ADAP-SU):
-        If Sbar2 = 1 Then Sbar1 = 1 Else Sbar1 = 0
+        If stock = 1 Then Sbar1 = 1 Else Sbar1 = 0
         ' Only the first two "?" are replaced, and by three digits, so the code grows by one
         ' character and the third "?" moves to position 8. Every later offset refers to this
         ' expanded code: "ITSC???S??STllE" with rating 250 becomes "ITSC250?S??STllE". The offsets
@@ -225,16 +225,16 @@ Module Cat_IT
         If Tx = "?!" Then Ref0 = Left(Ref0, 4) + TxtRating(1) + Mid(Ref0, 7)
 
         'oTratar do bus ad-hoc:
-        If Mid(Ref0, 5, 3) = "630" Then Pol = 5
+        If Mid(Ref0, 5, 3) = "630" Then Pol = TRIN2PE
 
         'otratar do E/G:
         If Mid(Ref0, 8, 1) = "?" Then
-            If Pol = 5 Then Tx = "G" Else Tx = "E"
+            If Pol = TRIN2PE Then Tx = "G" Else Tx = "E"
             Ref0 = Left(Ref0, 7) + Tx + Mid(Ref0, 9)
         End If
         'otratar do altura:
         If Mid(Ref0, 10, 2) = "??" Then
-            If CurrentRun(4) = 2 Then
+            If CurrentRun(4) = IP42 Then
                 Tx = "42"
             Else
                 Tx = "20"
@@ -243,21 +243,21 @@ Module Cat_IT
         End If
 
         'oTratar acrescimos para alimentadores:
-        If Mid(Ref0, 14, 2) = "ll" And FindParam(200, Libr, Reg, Idx) Then
-            Amp = Reg
-            If FindParam(201, Libr, Reg, Idx) Then Cabos1 = Reg Else Cabos1 = 0
-            If FindParam(202, Libr, Reg, Idx) Then Sbar1 = Reg Else Sbar1 = 0
+        If Mid(Ref0, 14, 2) = "ll" And FindParam(200, params, value, extra) Then
+            length = value
+            If FindParam(201, params, value, extra) Then Cabos1 = value Else Cabos1 = 0
+            If FindParam(202, params, value, extra) Then Sbar1 = value Else Sbar1 = 0
 
             'oDefinicao da via principal:
-            Tx = Format(Amp + Cabos1 + Sbar1, "0000")
+            Tx = Format(length + Cabos1 + Sbar1, "0000")
             If Sbar1 > 0 Then
-                Tx = Tx + "S" + Format(Amp, "0000") + "B" + Format(Cabos1, "0000") + "S" + Format(Sbar1, "0000")
+                Tx = Tx + "S" + Format(length, "0000") + "B" + Format(Cabos1, "0000") + "S" + Format(Sbar1, "0000")
             ElseIf Cabos1 > 0 Then
-                Tx = Tx + "S" + Format(Amp, "0000") + "B" + Format(Cabos1, "0000")
+                Tx = Tx + "S" + Format(length, "0000") + "B" + Format(Cabos1, "0000")
             Else
                 'oVer 1o. se ha ' reducao de parafuso:
-                If Amp >= 600 And Amp < 3000 And Amp <> 1200 And FindParam(208, Libr, Reg, Idx) Then
-                    If Amp < 1200 Then Tx = "A" Else Tx = "B"
+                If length >= 600 And length < 3000 And length <> 1200 And FindParam(208, params, value, extra) Then
+                    If length < 1200 Then Tx = "A" Else Tx = "B"
                     Ref0 = Left(Ref0, 9) + "42" + Mid(Ref0, 12)
                 End If
             End If
@@ -266,7 +266,7 @@ Module Cat_IT
         End If
 
         KVar = Ref0
-        KVar2 = Libr
+        KVar2 = params
 
     End Sub
 
@@ -278,39 +278,32 @@ Module Cat_IT
 
     '=====================================================================================
     Private Function TxtRating(ByRef k As Short) As String
-        Dim Rati As Short
-        Dim TxtRat As String
+        Dim rating As Short
 
-        Rati = CurrentRun(2)
+        rating = CurrentRun(2)
         'ATT: Mudar isto logo que a IT integrar
         'o alim simplificado de 4000mm:
         'Obs:Cuidado com o Cat_AC, que tambem tem
         'uma rotina que faz o cancelamento automatico do alim.simplificado
         'quando codigo=2!
 
-        If (k = 1) And (Rati = 250) Then Rati = 400
+        If (k = 1) And (rating = 250) Then rating = 400
 
-        TxtRat = Format(Rati, "000")
-
-        TxtRating = TxtRat
+        TxtRating = Format(rating, "000")
     End Function
 
     'oRotinas Gerais de Desenho 3D:
     '===========================================================================
     Sub IT_Begin3D(ByRef retract As Short, ByRef height As Short, ByRef begin As Boolean)
         Dim BR As AcadBlockReference
-        Dim NBkP As String
 
         'Segmento localizado:
         If begin Then
-            NBkP = "devsnap1"
-            Insert(NBkP, PT000, 30.0, 180.0)
+            Insert("devsnap1", PT000, 30.0, 180.0)
         Else
-            NBkP = "devsnap2"
-            Insert(NBkP, PT000, 30.0, 180.0)
+            Insert("devsnap2", PT000, 30.0, 180.0)
         End If
-        NBkP = "IT_ending"
-        BR = Insert(NBkP, PT000, 1.0, 0.0)
+        BR = Insert("IT_ending", PT000, 1.0, 0.0)
         Call ExplodeStretch(BR, True, False, "0")
         ' Retraction and height are read from KVar and KVar2(1) right after ExplodeStretch, before
         ' another call can overwrite these globals.
@@ -318,61 +311,52 @@ Module Cat_IT
         height = KVar2(1)
 
         'oRealinhamento das coordenadas X locais:
-        NBkP = "TRANSX"
-        Call UCS(NBkP, retract)
+        Call UCS("TRANSX", retract)
 
     End Sub
 
     '=====================================================================================
     Sub IT_End3D()
         Dim BR As AcadBlockReference
-        Dim NBkP As String
 
-        NBkP = "IT_ending"
-        BR = Insert(NBkP, PT000, 1.0, 180.0)
+        BR = Insert("IT_ending", PT000, 1.0, 180.0)
         Call ExplodeStretch(BR, True, True, "0")
-        NBkP = "devsnap2"
-        Call Insert(NBkP, PT000, 30.0, 0.0)
+        Call Insert("devsnap2", PT000, 30.0, 0.0)
 
     End Sub
 
     '=====================================================================================
     '=====================================================================================
     Sub IT__Straight3D_()
-        Dim Vars, Conta, Aux As Object
+        Dim Vars, value, extra As Object
         Dim Pt(2) As Double
-        Dim isRig, Entr, P1, Retrat As Short
+        Dim code, retract, height, length As Short
         Dim Pa As Integer
-        Dim NBkP As String
 
         Vars = KVar
-        isRig = Vars(0)
+        code = Vars(0)
 
-        Call IT_Begin3D(Entr, P1, True)
+        Call IT_Begin3D(retract, height, True)
 
         'obtem o comprimento:
-        Call FindParam(200, Vars, Conta, Aux)
-        Retrat = Conta
+        Call FindParam(200, Vars, value, extra)
+        length = value
 
         'oCorpo da barra:
-        If (isRig And 32256) = 8704 Then
-            NBkP = "PUSH+TRANSX"
-            Call UCS(NBkP, 20)
+        If (code And 32256) = 8704 Then
+            Call UCS("PUSH+TRANSX", 20)
             ' Example: length 3000 and retraction 40 give a 2920 main profile and a 2880 TR
             ' profile, drawn offset 20 along X.
-            Call InsertProfile((Retrat - Entr) - Entr - 40, True, "TR")
-            NBkP = "POP"
-            Call UCS(NBkP)
+            Call InsertProfile((length - retract) - retract - 40, True, "TR")
+            Call UCS("POP")
         End If
         'oRealinhamento das coordenadas X locais:
-        Call InsertProfile((Retrat - Entr) - Entr, False, "")
-        NBkP = "TRANSX"
-        Call UCS(NBkP, Entr)
+        Call InsertProfile((length - retract) - retract, False, "")
+        Call UCS("TRANSX", retract)
 
         'oMandar BLOCOS para os Busbars se Rigidos:
-        If (isRig And 32256) = 8704 Then
-            NBkP = "PUSH+ROTX"
-            Call UCS(NBkP, , -90, 0)
+        If (code And 32256) = 8704 Then
+            Call UCS("PUSH+ROTX", , -90, 0)
             Pt(0) = -300 : Pt(2) = 0
 
             ' Plug height is 26 for ratings below 630 and 29.5 otherwise.
@@ -386,13 +370,11 @@ Module Cat_IT
             ' with at most nine. For length 3000 they land at 300, 900, …, 2700: five blocks,
             ' stopping once less than 300 would remain.
             For Pa = 1 To 9
-                NBkP = "plugsnap"
-                Call Insert(NBkP, Pt, 20.0, 90.0)
+                Call Insert("plugsnap", Pt, 20.0, 90.0)
                 Pt(0) -= 600
-                If Retrat + Pt(0) < 300 Then Exit For
+                If length + Pt(0) < 300 Then Exit For
             Next
-            NBkP = "POP"
-            Call UCS(NBkP)
+            Call UCS("POP")
         End If
 
         Call IT_End3D()
@@ -401,63 +383,56 @@ Module Cat_IT
 
     '=====================================================================================
     Sub IT__Elbow3D_()
-        Dim Vars, Parr As Object
-        Dim BPcount, retr, P1, Complementar As Short
-        Dim NBkP As String
+        Dim Vars, path As Object
+        Dim height, retr, pathIdx, section As Short
 
         Vars = KVar
-        Complementar = Vars(0) And 32256
+        section = Vars(0) And 32256
 
         'oObtencao do valor max. de altura para todo o desenvolvimento:
-        Call IT_Begin3D(retr, BPcount, True)
+        Call IT_Begin3D(retr, height, True)
 
         ' This PUSH is restored by "POP+PUSH" before the complementary profile and dropped by
         ' "FORGET" at the end, so the UCS stack stays balanced on both paths.
-        NBkP = "PUSH"
-        Call UCS(NBkP)
+        Call UCS("PUSH")
 
         'oInsercao dos perfis Princ/inferior:
-        P1 = 1
-        Parr = GetPathFromParams(Vars, retr, retr, P1)
-        Call InsertProfile(Parr, False, "")
-        NBkP = "TRANSX"
-        Call UCS(NBkP, retr)
+        pathIdx = 1
+        path = GetPathFromParams(Vars, retr, retr, pathIdx)
+        Call InsertProfile(path, False, "")
+        Call UCS("TRANSX", retr)
 
         Call IT_End3D()
 
 
         ' Only 11264 (after the 32256 mask) draws a second profile, using path index 2 and its own
         ' end pieces.
-        If Complementar = 11264 Then
+        If section = 11264 Then
             'oInsercao do perfil Complementar:
-            NBkP = "POP+PUSH"
-            Call UCS(NBkP)
-            P1 = 2
-            Parr = GetPathFromParams(Vars, retr, retr, P1)
-            Call InsertProfile(Parr, False, "")
-            NBkP = "TRANSX"
-            Call UCS(NBkP, retr)
+            Call UCS("POP+PUSH")
+            pathIdx = 2
+            path = GetPathFromParams(Vars, retr, retr, pathIdx)
+            Call InsertProfile(path, False, "")
+            Call UCS("TRANSX", retr)
 
             Call IT_End3D()
 
         End If
 
-        NBkP = "FORGET"
-        Call UCS(NBkP)
+        Call UCS("FORGET")
 
     End Sub
 
     '=====================================================================================
     Sub IT__Alim3D_()
         Dim Vars As Object
-        Dim TpAlim, Lad, Tip, Retrat, P1, N1500 As Short
-        Dim Op As String
+        Dim TpAlim, Lad, Tip, length, height, retract As Short
+        Dim blockName As String
         Dim BR As AcadBlockReference
         Dim BarL(2), Dist(2) As Short
-        Dim BPcount As Short
-        Dim Conta, Aux As Object
-        Dim NBkP As String
-        Dim EspPorta As Boolean
+        Dim rating As Short
+        Dim value, extra As Object
+        Dim pushed As Boolean
 
         Vars = KVar
         ' The code packs three fields: bits 9–14 (mask 32256) give TpAlim, bits 0–4 (mask 31) Tip,
@@ -465,8 +440,8 @@ Module Cat_IT
         TpAlim = Vars(0) And 32256
         Tip = Vars(0) And 31
         Lad = Vars(0) And 480
-        BPcount = CurrentRun(2)
-        If FindParam(200, Vars, Conta, Aux) Then Retrat = Conta Else Retrat = 0
+        rating = CurrentRun(2)
+        If FindParam(200, Vars, value, extra) Then length = value Else length = 0
 
         ' Only types 512, 2048/4608 and 3584 are drawn; any other type exits before anything is
         ' inserted or the UCS changes. Only type 512 sets BarL.
@@ -475,132 +450,117 @@ Module Cat_IT
                 'Definir parametros de corte / g&g:
                 BarL(0) = 10 : BarL(1) = 355 : BarL(2) = 200
                 Dist(0) = 140 : Dist(1) = 5
-                If BPcount < 630 Then Dist(2) = 25 Else Dist(2) = 32
-                ' For type 512, Retrat grows by 5 here and loses BarL(0) = 10 below, a net -5;
+                If rating < 630 Then Dist(2) = 25 Else Dist(2) = 32
+                ' For type 512, length grows by 5 here and loses BarL(0) = 10 below, a net -5;
                 ' Dist(0) becomes 135.
-                Retrat += BarL(0) / 2
+                length += BarL(0) / 2
                 Dist(0) -= BarL(0) / 2
 
             Case 2048, 4608
-                Op = "IT_cbl"
-                If BPcount < 630 Then
-                    Op += "400"
+                blockName = "IT_cbl"
+                If rating < 630 Then
+                    blockName += "400"
                 Else
-                    Op += "630"
+                    blockName += "630"
                 End If
                 ' Example: rating 400 with a Lad bit set gives "IT_cbl400b".
-                If Lad Then Op += "b"
+                If Lad Then blockName += "b"
 
             Case 3584
                 If Tip = 11 Then
-                    Op = "IT_closeL"
+                    blockName = "IT_closeL"
                 Else
-                    Op = "IT_closeR"
+                    blockName = "IT_closeR"
                 End If
-                If CurrentRun(4) <> 2 Then Op += "20"
+                If CurrentRun(4) <> IP42 Then blockName += "20"
 
             Case Else
                 Exit Sub
 
         End Select
 
-        ' EspPorta records the extra PUSH made on the Tip = 1 paths, so the matching POP at the
+        ' pushed records the extra PUSH made on the Tip = 1 paths, so the matching POP at the
         ' end runs exactly once.
-        EspPorta = False
+        pushed = False
 
         If Tip <> 1 Then
 
-            If Retrat > 0 Then
-                Call IT_Begin3D(N1500, P1, True)
-                Retrat -= BarL(0)
+            If length > 0 Then
+                Call IT_Begin3D(retract, height, True)
+                length -= BarL(0)
 
                 ' The profile is drawn only when it is longer than the end piece's retraction.
-                If Retrat > N1500 Then Call InsertProfile(Retrat - N1500, False, "")
+                If length > retract Then Call InsertProfile(length - retract, False, "")
                 If BarL(0) > 0 Then
-                    NBkP = "TRANSX"
-                    Call UCS(NBkP, BarL(0))
+                    Call UCS("TRANSX", BarL(0))
                 End If
 
             Else
-                NBkP = "devsnap1"
-                Call Insert(NBkP, PT000, 30.0, 180.0)
+                Call Insert("devsnap1", PT000, 30.0, 180.0)
             End If
 
         Else
 
-            If Retrat > 0 Then
+            If length > 0 Then
                 If TpAlim = 512 Then
-                    NBkP = "TRANSX"
-                    Call UCS(NBkP, Retrat)
+                    Call UCS("TRANSX", length)
                 End If
-                NBkP = "PUSH+ROTZ"
-                Call UCS(NBkP, , 180, 0)
-                Call IT_Begin3D(N1500, P1, False)
-                NBkP = "POP"
-                Call UCS(NBkP)
+                Call UCS("PUSH+ROTZ", , 180, 0)
+                Call IT_Begin3D(retract, height, False)
+                Call UCS("POP")
 
                 'oMove pra extremo da primeira barra do alimentador:
-                NBkP = "PUSH+TRANSX"
-                Call UCS(NBkP, -Retrat)
-                EspPorta = True
-                Retrat -= BarL(0)
+                Call UCS("PUSH+TRANSX", -length)
+                pushed = True
+                length -= BarL(0)
 
                 'oRedesenho da condicao inicial (indevida):
-                If Retrat > N1500 Then
-                    NBkP = "PUSH"
-                    Call UCS(NBkP)
+                If length > retract Then
+                    Call UCS("PUSH")
                     If BarL(0) > 0 Then
-                        NBkP = "TRANSX"
-                        Call UCS(NBkP, BarL(0))
+                        Call UCS("TRANSX", BarL(0))
                     End If
-                    Call InsertProfile(Retrat - N1500, False, "")
-                    NBkP = "POP"
-                    Call UCS(NBkP)
+                    Call InsertProfile(length - retract, False, "")
+                    Call UCS("POP")
                 End If
 
             Else
-                NBkP = "PUSH"
-                Call UCS(NBkP)
+                Call UCS("PUSH")
 
                 'oMove pra extremo da primeira barra do alimentador:
-                EspPorta = True
+                pushed = True
 
-                NBkP = "devsnap2"
-                Call Insert(NBkP, PT000, 30.0, 0.0)
+                Call Insert("devsnap2", PT000, 30.0, 0.0)
 
             End If
-            NBkP = "ROTZ"
-            Call UCS(NBkP, , 180, 0)
+            Call UCS("ROTZ", , 180, 0)
         End If
 
         'oBarra da esquerda se houver:
         If BarL(1) Then
             If Tip = 1 Then
-                NBkP = "PUSH+ROTX"
-                Call UCS(NBkP, , 180)
+                Call UCS("PUSH+ROTX", , 180)
             End If
             Call MakeBars(Vars, BarL, Dist, 0)
             If Tip = 1 Then
-                NBkP = "POP"
-                Call UCS(NBkP)
+                Call UCS("POP")
             End If
 
         End If
 
-        ' For type 512 Op is never assigned. Nothing compares equal to "" in VB, so no block is
+        ' For type 512 blockName is never assigned. Nothing compares equal to "" in VB, so no block is
         ' inserted.
-        If Op <> "" Then
+        If blockName <> "" Then
 
-            BR = Insert(Op, PT000, 1.0, 0.0)
+            BR = Insert(blockName, PT000, 1.0, 0.0)
             If TpAlim = 3584 Then
                 Call ExplodeStretch(BR, True, True, "0")
             End If
 
         End If
 
-        If EspPorta Then
-            NBkP = "POP"
-            Call UCS(NBkP)
+        If pushed Then
+            Call UCS("POP")
         End If
 
 
@@ -630,7 +590,7 @@ Module Cat_IT
     '=====================================================================================
     Sub IT__StdDims_()
         'Ver botoes permitidos (Vars) e extracao de valores p/ retornar em kvar:
-        Dim Ref0, Tx, Tx2, Tx3, St As String
+        Dim Ref0, Tx, kind, lenDigits, St As String
 
 
         Ref0 = KVar
@@ -638,30 +598,30 @@ Module Cat_IT
         St = ""
 
         Tx = Mid(Ref0, 1, 4)
-        Tx2 = Mid(Ref0, 12, 2)
-        Tx3 = Mid(Ref0, 14, 2)
+        kind = Mid(Ref0, 12, 2)
+        lenDigits = Mid(Ref0, 14, 2)
 
         ' Offsets refer to the expanded finished code: "ITSC250ES42ST..." has "ST" at 12–13 and
         ' the length digits at 14–15. Example: "30" gives "l=3000".
-        If Tx = "ITSC" And (Tx2 <> "") Then
-            If Tx2 = "ST" Then
+        If Tx = "ITSC" And (kind <> "") Then
+            If kind = "ST" Then
 
                 'oEtiqueta de comprimento comp.30cm ou 18cm ou 12cm:
-                If (Tx3 = "30") Or (Tx3 = "18") Or (Tx3 = "12") Then
-                    St = "l=" & Tx3 & "00"
+                If (lenDigits = "30") Or (lenDigits = "18") Or (lenDigits = "12") Then
+                    St = "l=" & lenDigits & "00"
 
                 End If
 
-            ElseIf Tx2 = "EI" Or Tx2 = "EO" Or Tx2 = "TA" Or Tx2 = "TB" Then
+            ElseIf kind = "EI" Or kind = "EO" Or kind = "TA" Or kind = "TB" Then
 
                 ' The fixed 280 matches the leg values in ITC_DirChgs_; TA and TB add a third leg
                 ' c.
-                Dim Reg As Short = 280
+                Dim leg As Short = 280
 
                 'Parametro com os afastamentos:
-                If Reg > 0 Then
-                    St = "a=" & Reg & ",b=" & Reg
-                    If Tx2 = "TA" Or Tx2 = "TB" Then St += ",c=" & Reg
+                If leg > 0 Then
+                    St = "a=" & leg & ",b=" & leg
+                    If kind = "TA" Or kind = "TB" Then St += ",c=" & leg
                 End If
 
             End If

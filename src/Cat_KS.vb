@@ -37,7 +37,7 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_Polarities_()
-        Run.KVar = {3S, 4S}
+        Run.KVar = {TRIPE, TRINPE}
     End Sub
     Sub KSC_Polarities_()
         KSA_Polarities_()
@@ -49,7 +49,7 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_Options_()
-        Run.KVar = {1S}
+        Run.KVar = {NONE}
     End Sub
     Sub KSC_Options_()
         KSA_Options_()
@@ -77,21 +77,21 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_Alims_()
-        ' Dx is taken from Run.KVar only when it holds a Short; any other type leaves 0 and
+        ' rating is taken from Run.KVar only when it holds a Short; any other type leaves 0 and
         ' selects the rating-250-and-under values.
-        Dim In0 As Short, j1 As Short, j2 As Short, j3 As Short, j4 As Short, Dx As Short
+        Dim In0 As Short, j1 As Short, j2 As Short, j3 As Short, j4 As Short, rating As Short
 
         If VarType(Run.KVar) = VariantType.Short Then
-            Dx = Run.KVar
+            rating = Run.KVar
         End If
 
         ' Ratings: above 630 use 1101, 401 to 630 use 1001, 251 to 400 use 688, up to 250 use 585.
-        If Dx > 400 Then
+        If rating > 400 Then
             j1 = 172
             j2 = &H50S
             j3 = &HAB
             j4 = &HAB
-            If Dx > 630 Then
+            If rating > 630 Then
                 In0 = 1101
             Else
                 In0 = 1001
@@ -101,7 +101,7 @@ Module Cat_KS
             j2 = &H5C3D
             j3 = &H5F
             j4 = &H61
-            If Dx > 250 Then
+            If rating > 250 Then
                 In0 = 688
             Else
                 In0 = 585
@@ -137,19 +137,19 @@ Module Cat_KS
         Modif(Run.KVar, 1, 12)
 
         '** STRAIGHT ONLY - NO ELBOW + NEUTRAL ON TOP
-        If Dx <> 100 Then Modif(&H960S, -1S, 0)
+        If rating <> 100 Then Modif(&H960S, -1S, 0)
 
         '** OK CU
-        If Dx > 400 Then Modif(&H1200S, -1S, 0)
+        If rating > 400 Then Modif(&H1200S, -1S, 0)
 
     End Sub
     Sub KSC_Alims_()
-        Dim Dx As Short
+        Dim rating As Short
 
-        ' Dx must be read before KSA_Alims_ runs, because that call replaces Run.KVar with the
+        ' rating must be read before KSA_Alims_ runs, because that call replaces Run.KVar with the
         ' table.
         If VarType(Run.KVar) = VariantType.Short Then
-            Dx = Run.KVar
+            rating = Run.KVar
         End If
 
         KSA_Alims_()
@@ -159,7 +159,7 @@ Module Cat_KS
         Modif(&H13E0S, -1S, 0)
 
         '*** SUPPRESSION DU CABLE ALI SEULEMENT
-        If Dx < 400 Then Modif(&HA00S, -1S, 0)
+        If rating < 400 Then Modif(&HA00S, -1S, 0)
 
 
     End Sub
@@ -171,11 +171,11 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_Straights_()
-        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, Dx As Short
+        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, rating As Short
         Dim O1 As Object, Ds As Boolean
 
         If VarType(Run.KVar) = VariantType.Short Then
-            Dx = Run.KVar
+            rating = Run.KVar
         End If
 
 
@@ -211,12 +211,12 @@ Module Cat_KS
         ' 9 values per row.
         Modif(Run.KVar, 1, 9)
 
-        If Dx <= 400 Then
+        If rating <= 400 Then
             Modif(&H1A08S, 0, 3)
         End If
 
         If Ds Then
-            If Dx <= 400 Then
+            If rating <= 400 Then
                 Modif(&H1E07S, 2200, 6)
             End If
             Modif(&H1604S, -1S, 0)
@@ -257,12 +257,12 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_DirChgs_()
-        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, j5 As Short, Dx As Short
+        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, j5 As Short, rating As Short
         Dim j6 As Short, j7 As Short, j8 As Short, j9 As Short, j10 As Short, Mr As Short
         Dim O1 As Object, Ds As Boolean, wi As Short, Wmax As Short
 
         If VarType(Run.KVar) = VariantType.Short Then
-            Dx = Run.KVar
+            rating = Run.KVar
         End If
 
 
@@ -279,7 +279,7 @@ Module Cat_KS
 
         '*** PREMIER VALEUR = max d'encombrement
 
-        If Dx > 400 Then
+        If rating > 400 Then
 
             Wmax = 290                                          'WIDE MAX
             If Ds Then
@@ -345,15 +345,12 @@ Module Cat_KS
 
     End Sub
     Sub KSC_DirChgs_()
-        Dim Mr As Short
-
         KSA_DirChgs_()
 
         '*** EV ZINC
 
-        Mr = 4480
         ' KSC uses 4480 here while KSA in KS_STEP uses 4484.
-        Modif(&H2A00S, Mr, 13)
+        Modif(&H2A00S, 4480S, 13)
 
         '*** PARTIE FIXE INV. Output
         Modif(&H2C00S, -1S, 0)
@@ -371,12 +368,12 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KSA_Fb_()
-        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, j5 As Short, j6 As Short, j7 As Short, j8 As Short, j9 As Short, j10 As Short, Dx As Short
+        Dim j1 As Short, j2 As Short, j3 As Short, j4 As Short, j5 As Short, j6 As Short, j7 As Short, j8 As Short, j9 As Short, j10 As Short, rating As Short
         Dim j11 As Short, j12 As Short, j13 As Short, j14 As Short
         Dim O1 As Object = Nothing, Ds As Boolean
 
         If VarType(Run.KVar) = VariantType.Short Then
-            Dx = Run.KVar
+            rating = Run.KVar
         End If
 
         '*** SIZES
@@ -384,7 +381,7 @@ Module Cat_KS
             Ds = O1 = 0
         End If
 
-        If Dx > 400 Then
+        If rating > 400 Then
             If Ds Then
                 j1 = 290 : j2 = 785          'A
                 j3 = 290 : j4 = 785          'B
@@ -629,13 +626,13 @@ Module Cat_KS
     '*
     '*********************************************************************************
     Sub KS__FinishRef_()
-        Dim Lb As String, Sz As String, O1 As Object, sn As Object, Dx As Short
-        Dim nb As Short, J1 As Short, j3 As Short, typ As Short, J4 As Short
-        Dim bal As Boolean, Neu As Boolean, Alu As Boolean, O2 As Object, Ds As Boolean
+        Dim Lb As String, Sz As String, O1 As Object, params As Object, Dx As Short
+        Dim rating As Short, J1 As Short, j3 As Short, typ As Short, J4 As Short
+        Dim bal As Boolean, Neu As Boolean, hasLenCode As Boolean, O2 As Object, Ds As Boolean
 
-        ' Lb and sn are taken before Run.KVar is cleared, and both are written back at the end.
+        ' Lb and params are taken before Run.KVar is cleared, and both are written back at the end.
         Lb = Run.KVar
-        sn = Run.KVar2
+        params = Run.KVar2
 
         Run.KVar = ""
 
@@ -643,7 +640,7 @@ Module Cat_KS
         '**** SIZES
         '****************************************
 
-        nb = Run.CurrentRun(2)
+        rating = Run.CurrentRun(2)
         J1 = Run.CurrentRun(3)
 
         '**** STANDARD
@@ -674,7 +671,7 @@ Module Cat_KS
         If Mid(Lb, 8, 1) = "?" Then
             ' Position 8 takes the pole count. A 3 becomes 4 for rating 1000 or when there is no
             ' neutral.
-            If J1 = 3 And (nb = 1000 Or Not Neu) Then J1 = 4
+            If J1 = 3 And (rating = 1000 Or Not Neu) Then J1 = 4
             Lb = Left(Lb, 7) & Format(J1, "0") & Mid(Lb, 9)
         End If
 
@@ -682,15 +679,15 @@ Module Cat_KS
         '*******************************************
         '  'ALIM, SUPP diam TETE DU CABLE ??!??tET4ll
         '*******************************************
-        Alu = Right(Lb, 2) = "ll"
+        hasLenCode = Right(Lb, 2) = "ll"
 
         ' A pattern ending in "ll" gets its last two characters replaced by a length code built in
         ' Sz. j3 is the index just before "ll", and Mid(Lb, j3 - 2, 2) reads the two family
         ' letters before the pole digit. For "KSA??ED4ll", j3 = 8 and the letters are "ED".
-        If Alu And FindParam(200, sn, O1, O2) Then
+        If hasLenCode And FindParam(200, params, O1, O2) Then
             Dx = O1
             j3 = Len(Lb) - 2
-            If FindParam(208, sn, O1, O2) Then
+            If FindParam(208, params, O1, O2) Then
                 Sz = "A"
                 If Mid(Lb, j3 - 2, 2) = "TR" Then Sz = "3A"
             Else
@@ -699,25 +696,25 @@ Module Cat_KS
                 Sz = Left(Format(Dx, "00"), 2)
                 If Mid(Lb, j3 - 2, 2) = "ED" Then 'ALIM ??!ED4ll
                     If Dx = 3000 Or Dx = 5000 Then
-                        If J1 <> 3 Or nb = 1000 Then
+                        If J1 <> 3 Or rating = 1000 Then
                             ' Same test as vf in KS__Straight3D_: bits &H1E0 of the first param
                             ' equal to &H80.
-                            bal = (sn(0) And &H1E0S) = &H80S
+                            bal = (params(0) And &H1E0S) = &H80S
                         Else
                             ' For 3 poles below rating 1000, the choice comes from the rating
                             ' alone (400 and under).
-                            bal = nb <= 400
+                            bal = rating <= 400
                         End If
                     Else
                         bal = False
                     End If
                     If bal Then
-                        If nb < 1000 Then
+                        If rating < 1000 Then
                             If Dx = 5000 Then
-                                If nb <= 400 Then Sz = Sz & "20" Else Sz = Sz & "18"
+                                If rating <= 400 Then Sz = Sz & "20" Else Sz = Sz & "18"
                             End If
                             If Dx = 3000 Then
-                                If nb <= 400 Then Sz = Sz & "12" Else Sz = Sz & "10"
+                                If rating <= 400 Then Sz = Sz & "12" Else Sz = Sz & "10"
                             End If
                         Else
                             If Dx = 5000 Then Sz = Sz & "11"
@@ -729,14 +726,14 @@ Module Cat_KS
                         If Dx = 5000 Then Sz = Sz & "10"
                         If Dx = 3000 Then Sz = Sz & "6"
                         If Dx = 2000 Then
-                            If nb <= 400 Then Sz = Sz & "8" Else Sz = Sz & "6"
+                            If rating <= 400 Then Sz = Sz & "8" Else Sz = Sz & "6"
                             ' Forces "!" into position 5 and keeps the total length, so j3
                             ' computed above still points before "ll". It also makes the profile
                             ' step further down use mode 3.
                             Lb = Left(Lb, 4) & "!ED4" & Mid(Lb, 9)
                         End If
                         If Dx = 1500 Then
-                            If nb <= 400 Then Sz = Sz & "6" Else Sz = Sz & "4"
+                            If rating <= 400 Then Sz = Sz & "6" Else Sz = Sz & "4"
                             Lb = Left(Lb, 4) & "!ED4" & Mid(Lb, 9)
                         End If
                         ' An 800 length gives "081". That is what produces the "ED408" text tested
@@ -756,7 +753,7 @@ Module Cat_KS
 
 
         If Lb.IndexOf("ET4A") > 0 And Not Ds Then            'ALIM ??!tET4A
-            If (sn(0) And &H1FS) = &H4S Then
+            If (params(0) And &H1FS) = &H4S Then
                 Sz = "CM4A"
             Else
                 Sz = "ET43A"
@@ -776,8 +773,8 @@ Module Cat_KS
             If Sz = "!" Then j3 = 3
             ' Dx holds the length read in the block above only when that block ran; otherwise it
             ' is still 0, and this test is false.
-            If Mid(Lb, 6, 3) = "ED3" And nb < 250 And (Dx = 3000 Or Dx = 5000) Then j3 = 3
-            If FindParam(208, sn, O1, O2) Then
+            If Mid(Lb, 6, 3) = "ED3" And rating < 250 And (Dx = 3000 Or Dx = 5000) Then j3 = 3
+            If FindParam(208, params, O1, O2) Then
                 If O2 = 1 Then j3 = 1
                 If Neu And Sz = "t" Then j3 = 3
                 If Not Neu And (Mid(Lb, 6, 2) = "ET" Or Mid(Lb, 6, 2) = "CM") Then j3 = 4
@@ -805,7 +802,7 @@ Module Cat_KS
         ' for the accessory step below.
         If bal Then
             Lb = Left(Lb, Len(Lb) - 4)
-            UpdateParam(212, sn, 1, 0)
+            UpdateParam(212, params, 1, 0)
         End If
 
 
@@ -813,15 +810,15 @@ Module Cat_KS
         If Right(Lb, 1) = "a" Then
             ' Masked values compare to the table keys in decimal: 10752 = &H2A00, 12288 = &H3000,
             ' 5632 = &H1600, 7680 = &H1E00.
-            j3 = sn(0) And &H7E00S
+            j3 = params(0) And &H7E00S
 
             Lb = Left(Lb, Len(Lb) - 1)
             'END
-            If Not Ds And FindParam(208, sn, O1, O2) Then
-                typ = sn(0) And &H1E0S
+            If Not Ds And FindParam(208, params, O1, O2) Then
+                typ = params(0) And &H1E0S
                 ' Leg widths: 200 or 250 up to rating 400, depending on the type bits (&H1E0), and
                 ' 290 above.
-                If nb <= 400 Then
+                If rating <= 400 Then
                     If typ = 32S Or typ = 64S Then J4 = 200 Else J4 = 250
                 Else
                     J4 = 290
@@ -843,18 +840,18 @@ Module Cat_KS
                 If j3 = 10752 Then
                     ' Only for &H2A00 with a neutral and no param 6. Suffix "1" or "2" says which
                     ' of params 200 and 201 equals the leg width; otherwise it stays "3".
-                    If Neu And Not FindParam(6, sn, O1, O2) Then
-                        If FindParam(200, sn, O1, O2) And O1 = J4 Then Sz = "1"
-                        If FindParam(201, sn, O1, O2) And O1 = J4 Then Sz = "2"
+                    If Neu And Not FindParam(6, params, O1, O2) Then
+                        If FindParam(200, params, O1, O2) And O1 = J4 Then Sz = "1"
+                        If FindParam(201, params, O1, O2) And O1 = J4 Then Sz = "2"
                         If typ = &H40S Or typ = &H20S And Sz = "3" Then
                             Lb = Lb.Replace("DLC", "DLR")
                         Else
-                            If typ = &H20S Then Lb = Lb.Replace("DLC", "DLL") : UpdateParam(212, sn, Nothing, 0)
+                            If typ = &H20S Then Lb = Lb.Replace("DLC", "DLL") : UpdateParam(212, params, Nothing, 0)
                         End If
                     End If
                 Else
-                    If FindParam(200, sn, O1, O2) And O1 = J4 Then
-                        If FindParam(202, sn, O1, O2) And O1 = J1 Then Sz = "1"
+                    If FindParam(200, params, O1, O2) And O1 = J4 Then
+                        If FindParam(202, params, O1, O2) And O1 = J1 Then Sz = "1"
                     End If
                 End If
                 Lb = Lb & Sz
@@ -864,13 +861,13 @@ Module Cat_KS
             Dx = 0
             ' The first of params 128, 256, 512 found adds a section suffix: "CF" in KS_STEP, "F"
             ' otherwise. Without any of them the suffix is "B", "A" or "0"/"01".
-            If FindParam(128, sn, O1, O2) Then
+            If FindParam(128, params, O1, O2) Then
                 Dx = 1
             Else
-                If FindParam(256, sn, O1, O2) Then
+                If FindParam(256, params, O1, O2) Then
                     Dx = 2
                 Else
-                    If FindParam(512, sn, O1, O2) Then
+                    If FindParam(512, params, O1, O2) Then
                         Dx = 3
                     End If
                 End If
@@ -883,12 +880,12 @@ Module Cat_KS
                 End If
             Else
                 'INT
-                If FindParam(6, sn, O1, O2) Then
+                If FindParam(6, params, O1, O2) Then
                     Lb = Lb & "B"
                     If bal Then O1 = Nothing Else O1 = 1
-                    UpdateParam(212, sn, O1, 0)
+                    UpdateParam(212, params, O1, 0)
                 Else
-                    If FindParam(208, sn, O1, O2) Then
+                    If FindParam(208, params, O1, O2) Then
                         Lb = Lb & "A"
                     Else
                         ' "01" only outside KS_STEP for the &H2A00 kits; everything else ends in
@@ -902,10 +899,10 @@ Module Cat_KS
         '****************************************
         '******      EXTENSION               ****
         '****************************************
-        If Not Ds And Neu And FindParam(16384, sn, O1, O2) Then
+        If Not Ds And Neu And FindParam(16384, params, O1, O2) Then
             ' Extension: the split &H2A00 references are folded back to the common one with an "M"
             ' suffix. Example: "KSA400DLR42A" becomes "KSA400DLC4AM".
-            j3 = sn(0) And &H7E00S
+            j3 = params(0) And &H7E00S
             If j3 = 10752 And Lb.IndexOf("DL") > 0 Then
                 Sz = Right(Lb, 3)
                 If Sz = "41A" Or Sz = "42A" Or Sz = "43A" Or Sz = "41F" Or Sz = "42F" Or Sz = "43F" Then
@@ -929,7 +926,7 @@ Module Cat_KS
         '*************************************************
         '  'aaa0ET430 aaa0ET450
         '*************************************************
-        If (Lb = "KSA400ET430" Or Lb = "KSA400ET450" Or Lb = "KSC400ET430") And nb < 400 Then
+        If (Lb = "KSA400ET430" Or Lb = "KSA400ET450" Or Lb = "KSC400ET430") And rating < 400 Then
             Lb = Lb.Replace("400ET", "250ET")
         End If
 
@@ -938,7 +935,7 @@ Module Cat_KS
         End If
 
         Run.KVar = Lb
-        Run.KVar2 = sn
+        Run.KVar2 = params
 
     End Sub
 
@@ -1006,34 +1003,34 @@ Module Cat_KS
 
 
     Private Function TxtRating(ByRef k As Short, ByVal bAlu As Boolean) As String
-        Dim J1 As Short, J2 As Object
+        Dim rating As Short, family As Object
 
-        J1 = Run.CurrentRun(2)
+        rating = Run.CurrentRun(2)
         If k < 3 Then
             ' Str puts a leading space before a positive number; Mid(…, 2) drops it.
-            TxtRating = Mid(Str(J1), 2)
-            If k = 1 And J1 = 160 Then TxtRating = "250"
+            TxtRating = Mid(Str(rating), 2)
+            If k = 1 And rating = 160 Then TxtRating = "250"
 
-            If k = 2 And J1 < 400 Then TxtRating = "400"
+            If k = 2 And rating < 400 Then TxtRating = "400"
             Exit Function
         End If
 
         ' Modes 3 and 4 map the rating onto the reference family. Mode 4 keeps "630" for 500/630
-        ' even without bAlu. Mode 5 and up returns the J2 family ("250" or "800"). Example: rating
+        ' even without bAlu. Mode 5 and up returns the family ("250" or "800"). Example: rating
         ' 630, bAlu False gives "800" for mode 3, "630" for mode 4, "800" for mode 5. Ratings
         ' outside the cases return Nothing.
-        Select Case J1
+        Select Case rating
             Case 100, 160, 250
-                J2 = "250" : TxtRating = "250"
+                family = "250" : TxtRating = "250"
             Case 400
-                J2 = "250" : TxtRating = "400"
+                family = "250" : TxtRating = "400"
             Case 500, 630
-                J2 = "800" : If bAlu Or k = 4 Then TxtRating = "630" Else TxtRating = "800"
+                family = "800" : If bAlu Or k = 4 Then TxtRating = "630" Else TxtRating = "800"
             Case 800, 1000
-                J2 = "800" : If bAlu Then TxtRating = "1000" Else TxtRating = "800"
+                family = "800" : If bAlu Then TxtRating = "1000" Else TxtRating = "800"
         End Select
 
-        If k < 5 Then TxtRating = TxtRating Else TxtRating = J2
+        If k < 5 Then TxtRating = TxtRating Else TxtRating = family
     End Function
 
 
@@ -1115,112 +1112,112 @@ Module Cat_KS
     '*
     '******************************************************************
     Sub KS__Straight3D_()
-        Dim Dx As Short, Ft As Short, Dy As Double, Prof As Object, nbJ As AcadBlockReference
-        Dim Ch As Short, J2 As Short, nbE As Short, Lb As String, wie As Short, O1 As Object
-        Dim O2 As Object, O3 As Object, vf As Boolean, C1 As Boolean
+        Dim Dx As Short, Ft As Short, Dy As Double, plugPos As Object, nbJ As AcadBlockReference
+        Dim retract As Short, length As Short, nbE As Short, Lb As String, wie As Short, O1 As Object
+        Dim O2 As Object, O3 As Object, vf As Boolean, narrow As Boolean
         Dim pt(2) As Double
 
-        C1 = Run.CurrentRun(2) <= 400               'width
+        narrow = Run.CurrentRun(2) <= 400               'width
         O1 = Run.KVar
         Ft = O1(0)
         vf = (Ft And &H1E0S) = &H80S
 
-        KS_Begin3D(Ch, Dx, True)
+        KS_Begin3D(retract, Dx, True)
 
         '** Dx  = width...
         FindParam(200, O1, O2, O3)
-        J2 = O2
+        length = O2
 
         If (Ft And &H7E00S) = &H2200S Then        'Kit base
             '** neutral
             UCS("PUSH+TRANSX", 20, Nothing, Nothing)
             ' The kit base neutral is drawn 40 shorter and shifted 20, centring it inside the main
-            ' profile. The main profile below loses the retract Ch at each end.
-            InsertProfile(J2 - Ch - Ch - 40, True, "TR")
+            ' profile. The main profile below loses the retract at each end.
+            InsertProfile(length - retract - retract - 40, True, "TR")
             UCS("POP", Nothing, Nothing, Nothing)
         End If
 
-        InsertProfile(J2 - Ch - Ch, False, "")
-        UCS("TRANSX", Ch, Nothing, Nothing)
+        InsertProfile(length - retract - retract, False, "")
+        UCS("TRANSX", retract, Nothing, Nothing)
 
 
         If (Ft And &H7E00S) = &H2200S Then        'Encoche
-            If C1 Then
+            If narrow Then
                 ' Notch placement: snaps step back from -178 every 300 (600 when wider) and stop
                 ' once less than 378 (3 × 126) remains, at 9 at most; one last snap sits at -Dy.
-                ' For J2 = 3000 in the narrow case, snaps go at -178 … -2578 (9 of them), then at
+                ' For length = 3000 in the narrow case, snaps go at -178 … -2578 (9 of them), then at
                 ' -2878.
-                Dy = J2 - 157 + 35
+                Dy = length - 157 + 35
             Else
-                Dy = J2 - 230 + 35
+                Dy = length - 230 + 35
             End If
             pt(0) = -178 : pt(1) = Dx / 2 : pt(2) = 0
             For nbE = 1 To 9
                 Insert("plugsnap", pt, 20, -90)
-                If C1 Then
+                If narrow Then
                     pt(0) = pt(0) - 300
                 Else
                     pt(0) = pt(0) - 600
                 End If
-                If J2 + pt(0) < 3 * 126 Then Exit For
+                If length + pt(0) < 3 * 126 Then Exit For
             Next
             pt(0) = -Dy
             Insert("plugsnap", pt, 20, -90)
         End If
 
-        Prof = Nothing
+        plugPos = Nothing
 
         'KS
         If (Ft And &H7E00S) = &H1800S Then
-            Select Case J2
+            Select Case length
                 Case 3000, 5000
                     ' For 3 poles outside KSC and below 1000, the choice of plug layout comes from
                     ' the width alone and not from the type bits.
-                    If Run.CurrentRun(3) = 3S And Run.CurrentRun(1) <> "KSC" And Run.CurrentRun(2) <> 1000 Then vf = C1
+                    If Run.CurrentRun(3) = TRIPE And Run.CurrentRun(1) <> "KSC" And Run.CurrentRun(2) <> 1000 Then vf = narrow
                     If vf Then
-                        If C1 Then
-                            ' Prof holds pairs of offsets along -X: even index on the -Y side, odd
+                        If narrow Then
+                            ' plugPos holds pairs of offsets along -X: even index on the -Y side, odd
                             ' index on the +Y side. A 0 skips that side. Every array keeps an even
                             ' count.
-                            Prof = {365, 135, 865, 635, 1365, 1135, 1865, 1635, 2365, 2135, 2865, 2635, 3365, 3135, 3865, 3635, 4365, 4135, 4865, 4635}
+                            plugPos = {365, 135, 865, 635, 1365, 1135, 1865, 1635, 2365, 2135, 2865, 2635, 3365, 3135, 3865, 3635, 4365, 4135, 4865, 4635}
                             ' ReDim Preserve keeps the first 12 values, so 6 pairs for the 3000
                             ' length.
-                            If J2 = 3000 Then ReDim Preserve Prof(11) '** 7 canaux
+                            If length = 3000 Then ReDim Preserve plugPos(11) '** 7 canaux
                         Else
                             If Run.CurrentRun(2) < 1000 Then
-                                If J2 = 5000 Then
-                                    Prof = {500, 250, 1000, 750, 1500, 1250, 2000, 1750, 2750, 2250, 3250, 3000, 3750, 3500, 4250, 4000, 4750, 4500}
+                                If length = 5000 Then
+                                    plugPos = {500, 250, 1000, 750, 1500, 1250, 2000, 1750, 2750, 2250, 3250, 3000, 3750, 3500, 4250, 4000, 4750, 4500}
                                 Else
-                                    Prof = {500, 250, 1000, 750, 1750, 1250, 2250, 2000, 2750, 2500}
+                                    plugPos = {500, 250, 1000, 750, 1750, 1250, 2250, 2000, 2750, 2500}
                                 End If
                             Else
                                 'TD HT
-                                If J2 = 3000 Then Prof = {1000, 250, 2750, 750, 0, 1250, 0, 1750, 0, 2250}
-                                If J2 = 5000 Then Prof = {1500, 250, 3500, 750, 0, 1250, 0, 1750, 0, 2250, 0, 2750, 0, 3250, 0, 3750, 0, 4250}
+                                If length = 3000 Then plugPos = {1000, 250, 2750, 750, 0, 1250, 0, 1750, 0, 2250}
+                                If length = 5000 Then plugPos = {1500, 250, 3500, 750, 0, 1250, 0, 1750, 0, 2250, 0, 2750, 0, 3250, 0, 3750, 0, 4250}
                             End If
                         End If
                     Else
-                        If C1 Then
-                            Prof = {865, 135, 1865, 1135, 2865, 2135, 3865, 3135, 4865, 4135}
+                        If narrow Then
+                            plugPos = {865, 135, 1865, 1135, 2865, 2135, 3865, 3135, 4865, 4135}
                         Else
-                            Prof = {750, 250, 1750, 1250, 2750, 2250, 3750, 3250, 4750, 4250}
+                            plugPos = {750, 250, 1750, 1250, 2750, 2250, 3750, 3250, 4750, 4250}
                         End If
-                        If J2 = 3000 Then
-                            ReDim Preserve Prof(5)
+                        If length = 3000 Then
+                            ReDim Preserve plugPos(5)
                         End If
                     End If
 
 
                 Case 1500, 2000
-                    If C1 Then
-                        Prof = {365, 135, 865, 635, 1365, 1135, 1865, 1635}
+                    If narrow Then
+                        plugPos = {365, 135, 865, 635, 1365, 1135, 1865, 1635}
                     Else
-                        Prof = {500, 250, 1250, 750, 1750, 1500}
+                        plugPos = {500, 250, 1250, 750, 1750, 1500}
                     End If
-                    If J2 = 1500 Then
+                    If length = 1500 Then
                         ' Drops the last pair: 8 values become 6 when the width is narrow, 6
                         ' become 4 when it is wide.
-                        ReDim Preserve Prof(UBound(Prof) - 2)
+                        ReDim Preserve plugPos(UBound(plugPos) - 2)
                     End If
 
             End Select
@@ -1229,47 +1226,47 @@ Module Cat_KS
         If (Ft And &H7E00S) = &H1A00S Then
             Select Case Ft And &H1F
                 Case 8
-                    If C1 Then
-                        Prof = {0, 135, 0, 635, 0, 1135, 0, 1635}
+                    If narrow Then
+                        plugPos = {0, 135, 0, 635, 0, 1135, 0, 1635}
                         If Run.CurrentRun(2) = 400 Then
                             ' Index 1 is the +Y plug of the first pair.
-                            Prof(1) = 150
+                            plugPos(1) = 150
                         End If
                     Else
-                        Prof = {0, 250, 0, 750, 0, 1250, 0, 1750}
+                        plugPos = {0, 250, 0, 750, 0, 1250, 0, 1750}
                     End If
-                    If J2 = 2000 Or J2 = 1500 Then
-                        ReDim Preserve Prof(5)
+                    If length = 2000 Or length = 1500 Then
+                        ReDim Preserve plugPos(5)
                     End If
-                Case 3 : Prof = {0, 250}
-                Case 9 : Prof = {0, 250, 0, 750, 0, 1250} : wie = 2250
+                Case 3 : plugPos = {0, 250}
+                Case 9 : plugPos = {0, 250, 0, 750, 0, 1250} : wie = 2250
             End Select
         End If
 
         '*** ROOM 1 plug
-        If Not Prof Is Nothing Then
+        If Not plugPos Is Nothing Then
             Lb = "KS_plug"
-            If C1 Then
+            If narrow Then
                 Lb = Lb & "250"
             Else
                 Lb = Lb & "800"
             End If
 
-            For nbE = 0 To UBound(Prof) Step 2
-                If Prof(nbE) > 0 Then
-                    pt(0) = -Prof(nbE) : pt(1) = -Dx / 2 : pt(2) = 0
+            For nbE = 0 To UBound(plugPos) Step 2
+                If plugPos(nbE) > 0 Then
+                    pt(0) = -plugPos(nbE) : pt(1) = -Dx / 2 : pt(2) = 0
                     Insert(Lb, pt, 1, -90)
                     ' In the wider case the snap sits 13 further from the plug, outward on both
                     ' sides.
-                    If Not C1 Then
+                    If Not narrow Then
                         pt(0) = pt(0) - 10 - 3
                     End If
                     Insert("plugsnap", pt, 30, -90)
                 End If
-                If Prof(nbE + 1) > 0 Then
-                    pt(0) = -Prof(nbE + 1) : pt(1) = Dx / 2 : pt(2) = 0
+                If plugPos(nbE + 1) > 0 Then
+                    pt(0) = -plugPos(nbE + 1) : pt(1) = Dx / 2 : pt(2) = 0
                     Insert(Lb, pt, 1, 90)
-                    If Not C1 Then
+                    If Not narrow Then
                         pt(0) = pt(0) + 10 + 3
                     End If
                     Insert("plugsnap", pt, 30, 90)
@@ -1279,7 +1276,7 @@ Module Cat_KS
 
 
         '*** ROOM 2
-        If FindParam(128, O1, O2, O3) Then wie = J2 - O2    'Separator rate
+        If FindParam(128, O1, O2, O3) Then wie = length - O2    'Separator rate
 
         '** room 2
         If wie > 0 Then
@@ -1303,34 +1300,31 @@ Module Cat_KS
     '*
     '******************************************************************
     Sub KS__Elbow3D_()
-        Dim Ft As Short, dx, nb As Short, O1, O2
-        Dim y As Short
+        Dim Ft As Short, retract, nb As Short, O1, O2
 
 
         O1 = Run.KVar
 
         Ft = O1(0) And &H7E00S      'Kit base
 
-        KS_Begin3D(dx, nb, True)
+        KS_Begin3D(retract, nb, True)
 
 
         ' Each extra branch returns to the saved start with POP+PUSH. FORGET at the end drops the
         ' last saved state.
         UCS("PUSH", Nothing, Nothing, Nothing)
-        y = 1
-        O2 = GetPathFromParams(O1, dx, dx, y)
+        O2 = GetPathFromParams(O1, retract, retract, 1)
         InsertProfile(O2, False, "")
-        UCS("TRANSX", dx, Nothing, Nothing)
+        UCS("TRANSX", retract, Nothing, Nothing)
 
         '** ending
         KS_End3D()
 
         If Ft = &H3400S Then   'Inverse ou modifié PERI
             UCS("POP+PUSH", Nothing, Nothing, Nothing)
-            y = 3
-            O2 = GetPathFromParams(O1, dx, dx, y)
+            O2 = GetPathFromParams(O1, retract, retract, 3)
             InsertProfile(O2, False, "")
-            UCS("TRANSX", dx, Nothing, Nothing)
+            UCS("TRANSX", retract, Nothing, Nothing)
 
             '** ending
             KS_End3D()
@@ -1338,10 +1332,9 @@ Module Cat_KS
         ' &H3400 draws path 3 and then path 2; &H2C00 draws only path 2.
         If Ft = &H2C00S Or Ft = &H3400S Then  'Inverse ou modifié SEPAR
             UCS("POP+PUSH", Nothing, Nothing, Nothing)
-            y = 2
-            O2 = GetPathFromParams(O1, dx, dx, y)
+            O2 = GetPathFromParams(O1, retract, retract, 2)
             InsertProfile(O2, False, "")
-            UCS("TRANSX", dx, Nothing, Nothing)
+            UCS("TRANSX", retract, Nothing, Nothing)
 
             '** ending
             KS_End3D()
@@ -1353,21 +1346,21 @@ Module Cat_KS
 
 
     Sub KS__Alim3D_()
-        Dim Ft As Short, dx As Short, wi As Short, nb As Short, Sz As Short, O1 As Object, O2 As Object, O3 As Object, Tit As String
+        Dim Ft As Short, dx As Short, rating As Short, nb As Short, section As Short, O1 As Object, O2 As Object, O3 As Object, Tit As String
         Dim bal As Boolean, dist As Short, nbJ As AcadBlockReference, pt(2) As Double
-        Dim Bar(2) As Short, Hei(2) As Short, typ As Short, Ch As Short, vf As Boolean
+        Dim Bar(2) As Short, Hei(2) As Short, typ As Short, retract As Short, vf As Boolean
 
         O1 = Run.KVar
 
-        Sz = O1(0) And &H7E00S
+        section = O1(0) And &H7E00S
         Ft = O1(0) And &H1E0S
-        wi = Run.CurrentRun(2)
+        rating = Run.CurrentRun(2)
 
         ' &H1200 is drawn the same way as &H800. Kinds outside the Select exit without drawing.
-        If Sz = &H1200S Then Sz = &H800S 'OK CU
+        If section = &H1200S Then section = &H800S 'OK CU
 
         dist = 0
-        Select Case Sz
+        Select Case section
             Case &H200S : GoTo String1      'alim
             Case &H800S : GoTo String2      'Cable
             Case &HA00S
@@ -1394,7 +1387,7 @@ String1:
             Bar(1) = 294 : Bar(2) = 141 - 60
             Tit = "KS_alim250"
             dist = Bar(0)
-            If Run.CurrentRun(3) = 3S Then Tit = Tit & "tri"     'alim trifaz
+            If Run.CurrentRun(3) = TRIPE Then Tit = Tit & "tri"     'alim trifaz
         End If
 
 
@@ -1430,7 +1423,7 @@ String2:
         '*** CLOSE ALUMINIUM
         '*****************************
 String3:
-        If wi <= 400 Then Tit = "KS_close250" Else Tit = "KS_close800"
+        If rating <= 400 Then Tit = "KS_close250" Else Tit = "KS_close800"
         GoTo EndString
 
 EndString:
@@ -1452,33 +1445,33 @@ EndString:
         ' the final POP balances it.
         If typ <> 1 And typ <> 7 And typ <> 8 Then
             If dist > 0 Then
-                KS_Begin3D(Ch, nb, True)
-                If Sz = &HA00S Then
+                KS_Begin3D(retract, nb, True)
+                If section = &HA00S Then
                     '** CTRL
-                    pt(0) = dist / 2 - Ch : pt(1) = 0 : pt(2) = 0
+                    pt(0) = dist / 2 - retract : pt(1) = 0 : pt(2) = 0
                     nbJ = Insert(Tit, pt, 1, 0)
                     Tit = ""
                     ' The rating is set to 800 only for this ExplodeStretch call and restored
                     ' right after, so later code sees the real rating.
                     Run.CurrentRun(2) = 800
                     ExplodeStretch(nbJ, True, True, "0")
-                    Run.CurrentRun(2) = wi
+                    Run.CurrentRun(2) = rating
 
                     dx = Run.KVar
                     ' dx is the value left in Run.KVar at this point. The two profile halves sit
                     ' either side of the control unit, 2·dx apart.
-                    InsertProfile(dist / 2 - Ch - dx, False, "")
+                    InsertProfile(dist / 2 - retract - dx, False, "")
                     UCS("TRANSX", dx + dx, Nothing, Nothing)
 
-                    InsertProfile(dist / 2 - Ch - dx, False, "")
+                    InsertProfile(dist / 2 - retract - dx, False, "")
 
-                    UCS("TRANSX", Ch, Nothing, Nothing)
+                    UCS("TRANSX", retract, Nothing, Nothing)
 
                     KS_End3D()
                 Else
                     dist -= Bar(0)
-                    If dist > Ch Then
-                        InsertProfile(dist - Ch, False, "")
+                    If dist > retract Then
+                        InsertProfile(dist - retract, False, "")
                     End If
                     If Bar(0) > 0 Then UCS("TRANSX", Bar(0), Nothing, Nothing)
                 End If
@@ -1487,7 +1480,7 @@ EndString:
             End If
         Else
             If dist > 0 Then
-                If Sz = &H200S Then
+                If section = &H200S Then
                     If Tit = "KS_alim250" Then   'ALIM TRI
                         UCS("TRANSX", -Bar(0), Nothing, Nothing)
                     End If
@@ -1497,14 +1490,14 @@ EndString:
                 UCS("PUSH+ROTZ", Nothing, 180, 0)
 
                 'Start
-                KS_Begin3D(Ch, nb, False)
+                KS_Begin3D(retract, nb, False)
                 UCS("POP", Nothing, Nothing, Nothing)
 
                 UCS("PUSH+TRANSX", -dist, Nothing, Nothing)
 
                 bal = True          'Pop to do after
                 dist -= Bar(0)
-                If dist > Ch Then
+                If dist > retract Then
                     UCS("PUSH", Nothing, Nothing, Nothing)
 
                     If Bar(0) > 0 Then
@@ -1512,7 +1505,7 @@ EndString:
                     End If
 
                     'gaine
-                    InsertProfile(dist - Ch, False, "")
+                    InsertProfile(dist - retract, False, "")
 
                     UCS("POP", Nothing, Nothing, Nothing)
                 End If
@@ -1540,7 +1533,7 @@ EndString:
         '** PLUG D'ALIM
         '***********************
         If Tit <> "" Then
-            If Sz = &H800S And (typ = 7 Or typ = 9) Then
+            If section = &H800S And (typ = 7 Or typ = 9) Then
                 UCS("PUSH+ROTX", Nothing, 180, Nothing)
             End If
             nbJ = Insert(Tit, PT000, 1, 0)
@@ -1551,7 +1544,7 @@ EndString:
 
                 UCS("ROTZ", Nothing, -90, Nothing)      'for close & for cable / alim
 
-                If wi < 400 Then
+                If rating < 400 Then
                     dist = 150
                 Else
                     dist = 190
@@ -1568,11 +1561,11 @@ EndString:
             End If
 
 
-            If Sz = &H800S And (typ = 7 Or typ = 9) Then
+            If section = &H800S And (typ = 7 Or typ = 9) Then
                 UCS("POP", Nothing, Nothing, Nothing)
             End If
 
-            If Sz = &HE00S Then
+            If section = &HE00S Then
                 ExplodeStretch(nbJ, True, True, "0")
             End If
 
@@ -1600,28 +1593,28 @@ EndString:
 
     Sub KS__FinishDev_()
         Dim ft As Short, O1 As Object, O2 As Object, O3 As Object, O4 As Object, af As Short, dx As Short
-        Dim wi As Short, amp As Short
+        Dim typ As Short, amp As Short
         Dim rl As String, Lb As String, rf As String, Sz As String, Lst As String         'Refs
         Dim tt As Short, tw As Short, rot As Short
-        Dim Eta As Short, Zon As Short
+        Dim ral As Short, Zon As Short
         Dim pt(2) As Double
 
         O1 = Run.KVar
         ft = O1(0)
-        wi = ft And &H1F
+        typ = ft And &H1F
 
         ' Mask &H7FE0 compares bits 5 to 14, one more bit than the usual &H7E00. The end piece is
         ' added only when no &H5801 accessory is already present (FindUdev returns 0).
         If (ft And &H7FE0S) = &H13C0S Then            'END SHEET
             O3 = {&H5801S}
             If FindUdev(&H5801S, O3) = 0 Then
-                If wi = 7 Or wi = 8 Then UCS("ROTZ", Nothing, 180, Nothing)
+                If typ = 7 Or typ = 8 Then UCS("ROTZ", Nothing, 180, Nothing)
                 FindParam(200, O1, O2, O4)
                 ' The piece sits 203 beyond the length, then 150 or 190 sideways depending on
                 ' rating (400 and up take 190).
                 dx = O2 + 203.0
                 UCS("TRANSX", dx, Nothing, Nothing)
-                If wi = 7 Or wi = 9 Then
+                If typ = 7 Or typ = 9 Then
                     dx = 90
                 Else
                     dx = -90
@@ -1660,12 +1653,12 @@ EndString:
                     '***************************
                     rl = GetPropConfig("PlateType", Lb)                       'Socket
                     '**** COLOR
-                    Eta = Val(GetPropConfig("Color", Lb))
+                    ral = Val(GetPropConfig("Color", Lb))
                     ' &H2329 is the default colour. Any other value, or a negated one for layouts
                     ' outside the standard list, adds "X" and a "RAL=" term to the reference.
-                    If Eta = 0 Then
+                    If ral = 0 Then
                         'defaut
-                        Eta = &H2329
+                        ral = &H2329
                     End If
 
                     If rl = "sockets" Then
@@ -1677,23 +1670,23 @@ EndString:
                         If rl = "panel" Then
                             Sz = "PS"
                             rl = GetPropConfig("SocketCutOut", Lb)
-                            If Eta = &H2329 Then
+                            If ral = &H2329 Then
                                 'sockets std with inserts
                                 If tw = 270 And af = 2 And (rl = "6585" Or rl = "90100") Or tw = 423 And af = 3 And rl = "90100" Then
                                     If af = 2 Then Sz = Sz & "2X" Else Sz = Sz & "3X"
                                     Sz = Sz & rl
                                 Else
-                                    Eta = -Eta
+                                    ral = -ral
                                 End If
                             End If
-                            If Eta <> &H2329 Then
+                            If ral <> &H2329 Then
                                 rf = "N=" & Format(af, "0") & ",S=" & rl
                             End If
                         End If
                         If rl = "wander" Then
                             Sz = "PG"
                             rl = GetPropConfig("SocketCutOut", Lb)
-                            If Eta = &H2329 Then
+                            If ral = &H2329 Then
                                 amp = Val(rl)
                                 ' Wander sockets: 25 or 32, with 2 outlets on 270, 3 outlets on
                                 ' 270 only for 25, or 3 on 423.
@@ -1701,10 +1694,10 @@ EndString:
                                     If af = 2 Then Sz = Sz & "2X" Else Sz = Sz & "3X"
                                     Sz = Sz & rl
                                 Else
-                                    Eta = -Eta
+                                    ral = -ral
                                 End If
                             End If
-                            If Eta <> &H2329 Then
+                            If ral <> &H2329 Then
                                 rf = "N=" & Format(af, "0") & ",S=" & rl
                             End If
                         End If
@@ -1716,7 +1709,7 @@ EndString:
                             Sz = "PM"                     'breaker
                             '** Module
                             rl = GetPropConfig("NbModules", Lb)                     'Modules
-                            If Eta = &H2329 Then
+                            If ral = &H2329 Then
                                 If rl = "8" And tw = 270 Then
                                     Sz = Sz & "08"
                                 ElseIf rl = "12.5" And tw = 270 Then
@@ -1724,10 +1717,10 @@ EndString:
                                 ElseIf rl = "21" And tw = 423 Then
                                     Sz = Sz & "21"
                                 Else
-                                    Eta = -Eta
+                                    ral = -ral
                                 End If
                             End If
-                            If Eta <> &H2329 Then rf = "M=" & rl
+                            If ral <> &H2329 Then rf = "M=" & rl
                         End If
 
                         '**** NSXM  PN12
@@ -1743,7 +1736,7 @@ EndString:
                     ElseIf rl = "cutout" Then
                         Sz = "PR"
                         ' A cut-out is always special and carries its A to D sizes in rf.
-                        Eta = -Eta
+                        ral = -ral
                         rl = GetPropConfig("A", Lb) : rf = "A=" & rl
                         rl = GetPropConfig("B", Lb) : rf = rf & ",B=" & rl
                         rl = GetPropConfig("C", Lb) : rf = rf & ",C=" & rl
@@ -1756,12 +1749,12 @@ EndString:
                     ' skipped without drawing.
                     If Len(Sz) > 0 Then
                         Sz = "KSD" & Format(tw, "000") & Sz
-                        If Eta <> &H2329 Then
+                        If ral <> &H2329 Then
                             Sz = Sz & "X"
                             ' The sign only flagged "special"; the RAL text always uses the
                             ' positive value.
-                            If Eta < 0 Then Eta = -Eta
-                            rl = "RAL=" & Format(Eta, "0")
+                            If ral < 0 Then ral = -ral
+                            rl = "RAL=" & Format(ral, "0")
                             If Len(rf) > 0 Then rf = rf & ","
                             rf = rf & rl
                         End If
@@ -1948,61 +1941,61 @@ EndString:
     '************************************************************************************
     Sub KS__StdDims_()
 
-        Dim Lb As String, Lx As String, bx As String
-        Dim Yx As String, I2 As Short
-        Dim Py As String, Pz As Short
+        Dim Lb As String, family As String, prefix As String
+        Dim lenCode As String, I2 As Short
+        Dim dims As String, famPos As Short
         '** format KSC100ET4A10
         '** format KSA100ET4A10x115
         '** format KSA1000v4l...
 
         Lb = Run.KVar : Run.KVar = ""
 
-        Py = ""
-        Dim Nl As Short
-        bx = Mid(Lb, 1, 3) 'KSA
-        If Mid(Lb, 4, 4) = "1000" Then Pz = 8 Else Pz = 7
-        ' Splits a reference into family letters (Lx) and the two following characters (Yx). Pz is
+        dims = ""
+        Dim leg As Short
+        prefix = Mid(Lb, 1, 3) 'KSA
+        If Mid(Lb, 4, 4) = "1000" Then famPos = 8 Else famPos = 7
+        ' Splits a reference into family letters (family) and the two following characters (lenCode). famPos is
         ' the first letter after the rating: 7, or 8 for the four-digit rating 1000. A digit at
-        ' Pz+2 means a two-letter family, anything else (Val gives 0) a three-letter one. Example:
-        ' "KSA400ED430" gives Lx "ED", Yx "30"; "KSA400DLC40" gives Lx "DLC", Yx "0".
-        If Val(Mid(Lb, Pz + 2, 1)) > 0 Then I2 = Pz + 3 Else I2 = Pz + 4
-        Lx = Mid(Lb, Pz, I2 - Pz - 1) : Yx = Mid(Lb, I2, 2)
+        ' famPos+2 means a two-letter family, anything else (Val gives 0) a three-letter one. Example:
+        ' "KSA400ED430" gives family "ED", lenCode "30"; "KSA400DLC40" gives family "DLC", lenCode "0".
+        If Val(Mid(Lb, famPos + 2, 1)) > 0 Then I2 = famPos + 3 Else I2 = famPos + 4
+        family = Mid(Lb, famPos, I2 - famPos - 1) : lenCode = Mid(Lb, I2, 2)
 
-        If (bx = "KSA" Or bx = "KSC") And Lx <> "" Then
-            If Lx = "ET" Or Lx = "ED" Or Lx = "EV" Or Lx = "TR" Then
+        If (prefix = "KSA" Or prefix = "KSC") And family <> "" Then
+            If family = "ET" Or family = "ED" Or family = "EV" Or family = "TR" Then
                 ' And binds tighter than Or here, so "25" counts only with EV and "08" only with
-                ' ED; the other lengths count for ET, ED, EV and TR. Yx "30" yields "a=3000".
-                If Yx = "50" Or Yx = "30" Or Yx = "25" And Lx = "EV" Or Yx = "20" Or Yx = "15" Or Yx = "08" And Lx = "ED" Then Py = "a=" & Yx & "00"
+                ' ED; the other lengths count for ET, ED, EV and TR. lenCode "30" yields "a=3000".
+                If lenCode = "50" Or lenCode = "30" Or lenCode = "25" And family = "EV" Or lenCode = "20" Or lenCode = "15" Or lenCode = "08" And family = "ED" Then dims = "a=" & lenCode & "00"
             Else
                 ' Only three-letter families whose next character is "0" get default legs. The
                 ' second letter "C" (DLC, DTC, DXC) picks the 165 value for the smaller ratings;
                 ' DLE and DLF take 250. All take 290 for the larger ones.
-                If (Lx = "DLC" Or Lx = "DLE" Or Lx = "DLF" Or Lx = "DTC" Or Lx = "DXC") And Mid(Yx, 1, 1) = "0" Then
-                    bx = Mid(Lb, 1, Pz - 1)
-                    If Mid(Lx, 2, 1) = "C" Then
-                        If bx = "KSA250" Or bx = "KSC250" Or bx = "KSA400" Or bx = "KSC400" Then
-                            Nl = 165
-                        ElseIf bx = "KSA630" Or bx = "KSC800" Or bx = "KSA1000" Then
-                            Nl = 290
+                If (family = "DLC" Or family = "DLE" Or family = "DLF" Or family = "DTC" Or family = "DXC") And Mid(lenCode, 1, 1) = "0" Then
+                    prefix = Mid(Lb, 1, famPos - 1)
+                    If Mid(family, 2, 1) = "C" Then
+                        If prefix = "KSA250" Or prefix = "KSC250" Or prefix = "KSA400" Or prefix = "KSC400" Then
+                            leg = 165
+                        ElseIf prefix = "KSA630" Or prefix = "KSC800" Or prefix = "KSA1000" Then
+                            leg = 290
                         End If
                     Else
-                        If bx = "KSA250" Or bx = "KSC250" Or bx = "KSA400" Or bx = "KSC400" Then
-                            Nl = 250
-                        ElseIf bx = "KSA630" Or bx = "KSC800" Or bx = "KSA1000" Then
-                            Nl = 290
+                        If prefix = "KSA250" Or prefix = "KSC250" Or prefix = "KSA400" Or prefix = "KSC400" Then
+                            leg = 250
+                        ElseIf prefix = "KSA630" Or prefix = "KSC800" Or prefix = "KSA1000" Then
+                            leg = 290
                         End If
                     End If
-                    ' Ratings not in either list leave Nl at 0, and the result stays "".
-                    If Nl > 0 Then
-                        Py = "a=" & Nl & ",b=" & Nl
-                        If Lx = "DTC" Then Py = Py & ",c=" & Nl
-                        If Lx = "DXC" Then Py = Py & ",c=" & Nl & ",d=" & Nl
+                    ' Ratings not in either list leave leg at 0, and the result stays "".
+                    If leg > 0 Then
+                        dims = "a=" & leg & ",b=" & leg
+                        If family = "DTC" Then dims = dims & ",c=" & leg
+                        If family = "DXC" Then dims = dims & ",c=" & leg & ",d=" & leg
                     End If
                 End If
             End If
         End If
 
-        Run.KVar = Py
+        Run.KVar = dims
 
     End Sub
 
