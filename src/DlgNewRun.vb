@@ -17,7 +17,7 @@ Friend Class DlgNewRun
         Dim nE As Short
         Dim sName As String
         Dim layer As Autodesk.AutoCAD.Interop.Common.AcadLayer
-        Dim bAdd As Boolean
+        Dim bUnlock As Boolean
         Dim bIsArray As Boolean
         Dim v1 As Object
         Dim v2 As Object
@@ -38,7 +38,7 @@ Friend Class DlgNewRun
             ' An array in DlgVar means a copy. The fields come from the array, and DlgVar gets " "
             ' so that the modification branch below fills the controls.
             DlgVar = v1(0)
-            bAdd = False
+            bUnlock = False
             If DlgVar = "" Then DlgVar = " "
             ' Look for a free name by suffix: base "A" tries "A", "A_001" and so on up to "A_999".
             ' A result of 3 from GetXRecord counts as free, as in the A to Z suggestion below. If
@@ -81,8 +81,8 @@ Friend Class DlgNewRun
                 'read data
                 strModif = DlgVar
                 ' A trailing "?" unlocks product, rating, polarity, option and layer for editing.
-                bAdd = (Microsoft.VisualBasic.Right(strModif, 1) = "?")
-                If bAdd Then strModif = Microsoft.VisualBasic.Left(strModif, Len(strModif) - 1)
+                bUnlock = (Microsoft.VisualBasic.Right(strModif, 1) = "?")
+                If bUnlock Then strModif = Microsoft.VisualBasic.Left(strModif, Len(strModif) - 1)
                 If GetXRecord("Run", strModif, v1) Then
                     DlgRet = 2
                     Exit Sub
@@ -108,7 +108,7 @@ Friend Class DlgNewRun
                 DlgRet = 2
                 Exit Sub
             End If
-            CbProduct.Enabled = bAdd
+            CbProduct.Enabled = bUnlock
             For nProd = CbRating.Items.Count - 1 To 0 Step -1
                 If Val(CbRating.Items(nProd)) = v1(2) Then
                     CbRating.SelectedIndex = nProd
@@ -119,7 +119,7 @@ Friend Class DlgNewRun
                 DlgRet = 2
                 Exit Sub
             End If
-            CbRating.Enabled = bAdd
+            CbRating.Enabled = bUnlock
             For nProd = CbPolarity.Items.Count - 1 To 0 Step -1
                 If Val(GetItemData(CbPolarity, nProd)) = v1(3) Then
                     CbPolarity.SelectedIndex = nProd
@@ -130,7 +130,7 @@ Friend Class DlgNewRun
                 DlgRet = 2
                 Exit Sub
             End If
-            CbPolarity.Enabled = bAdd
+            CbPolarity.Enabled = bUnlock
             For nProd = CbOption1.Items.Count - 1 To 0 Step -1
                 If Val(GetItemData(CbOption1, nProd)) = v1(4) Then
                     CbOption1.SelectedIndex = nProd
@@ -141,11 +141,11 @@ Friend Class DlgNewRun
                 DlgRet = 2
                 Exit Sub
             End If
-            CbOption1.Enabled = bAdd And (CbOption1.Items.Count > 1)
+            CbOption1.Enabled = bUnlock And (CbOption1.Items.Count > 1)
 
             'special case KT
             If ChkPlus.Visible Then
-                ChkPlus.Enabled = bAdd
+                ChkPlus.Enabled = bUnlock
                 ' For KT products the box shows KT_ED_STEP (checked when it is 2) and is locked.
                 ' It stays visible only when checked.
                 If strProd.StartsWith("KT") Then
@@ -157,7 +157,7 @@ Friend Class DlgNewRun
 
             If bIsArray = False Then
                 CbLayer.Text = v1(6)
-                CbLayer.Enabled = bAdd
+                CbLayer.Enabled = bUnlock
                 BtnOK.Enabled = True
             End If
         Else
@@ -276,16 +276,16 @@ Friend Class DlgNewRun
 			
 			' on vide la liste
 			nD = -1
-			nP = 4
-			If sName = "ITC" Then nP = 5
+			nP = TRINPE
+			If sName = "ITC" Then nP = TRIN2PE
 			CbPolarity.Items.Clear()
 			
 			' la nouvelle liste
 			For nProd = 1 To 20
 				Dim nPol As Short = GetProdPol(sName, nR, nProd)
-				' 0 ends the list and -1 skips an entry.
+				' 0 ends the list and GRAYED skips an entry.
 				If nPol = 0 Then Exit For
-                If nPol <> -1 Then
+                If nPol <> GRAYED Then
                     CbPolarity.Items.Add(GetPolName(nPol, sName))
                     SetItemData(CbPolarity, nPol)
                     If (nPol = nSelP) Or ((nPol = nP) And (nD < 0)) Then nD = CbPolarity.Items.Count - 1
@@ -303,7 +303,7 @@ Friend Class DlgNewRun
 		
 		Dim nProd As Short
 		Dim sName As String
-		Dim nN, nS, nSelO, nO, nD As Short
+		Dim nR, nPol, nSelO, nO, nD As Short
 		
 		nProd = CbProduct.SelectedIndex
 		If nProd < 0 Or bStop Then Exit Sub
@@ -311,11 +311,11 @@ Friend Class DlgNewRun
 		
 		nProd = CbRating.SelectedIndex
 		If nProd < 0 Then Exit Sub
-		nN = Val(CbRating.Items(nProd))
+		nR = Val(CbRating.Items(nProd))
 		
 		nProd = CbPolarity.SelectedIndex
 		If nProd < 0 Then Exit Sub
-        nS = Val(GetItemData(CbPolarity, nProd))
+        nPol = Val(GetItemData(CbPolarity, nProd))
 		
 		'anciennes options
 		nSelO = CbOption1.SelectedIndex
@@ -323,16 +323,16 @@ Friend Class DlgNewRun
 		nD = -1
 		nO = -1
 		' For ITC, option 2 is chosen when the old option is not offered.
-		If sName = "ITC" Then nO = 2
+		If sName = "ITC" Then nO = IP42
 		
 		'on vide la liste
 		CbOption1.Items.Clear()
 		
 		'la nouvelle liste
 		For nProd = 1 To 20
-			Dim nX As Short = GetProdOpt(sName, nN, nS, nProd)
+			Dim nX As Short = GetProdOpt(sName, nR, nPol, nProd)
 			If nX = 0 Then Exit For
-            If nX <> -1 Then
+            If nX <> GRAYED Then
                 CbOption1.Items.Add(GetOptName(nX, sName))
                 SetItemData(CbOption1, nX)
                 If (nX = nSelO) Or ((nX = nO) And (nD < 0)) Then nD = CbOption1.Items.Count - 1
@@ -345,18 +345,18 @@ Friend Class DlgNewRun
 		
 		'rating dynamique pour KTA et ITC
         If sName = "KTA" Or sName = "ITC" Then
-            nSelO = nN
+            nSelO = nR
             nD = -1
             CbRating.Items.Clear()
             For nProd = 1 To 20
-                nN = GetProdRating(sName, nProd)
-                If nN = 0 Then Exit For
+                nR = GetProdRating(sName, nProd)
+                If nR = 0 Then Exit For
                 ' Polarity 6 allows only 2500 and 3200 A, polarity 8 allows only 2500 A, and ITC
                 ' with polarity 4 drops 630 A.
-                If (nS <> 6 Or nN = 2500 Or nN = 3200) And (nS <> 8 Or nN = 2500) Then
-                    If sName = "KTA" Or nS <> 4 Or nN <> 630 Then
-                        CbRating.Items.Add(Str(nN) & " A")
-                        If nN = nSelO Then nD = CbRating.Items.Count - 1
+                If (nPol <> 6 Or nR = 2500 Or nR = 3200) And (nPol <> 8 Or nR = 2500) Then
+                    If sName = "KTA" Or nPol <> 4 Or nR <> 630 Then
+                        CbRating.Items.Add(Str(nR) & " A")
+                        If nR = nSelO Then nD = CbRating.Items.Count - 1
                     End If
                 End If
             Next nProd

@@ -224,45 +224,35 @@ Friend Class DlgTapOff
     ''' The handlers do not test Checked, so OptUtil also runs for the button being cleared.
     ''' </summary>
     Private Sub OptUtil1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil1.CheckedChanged
-        ' This local shadows the index field, so the field keeps pointing at the current
-        ' selection.
-        Dim index As Short = 1
-        OptUtil(index)
+        OptUtil(1)
     End Sub
 
     Private Sub OptUtil2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil2.CheckedChanged
-        Dim index As Short = 2
-        OptUtil(index)
+        OptUtil(2)
     End Sub
 
     Private Sub OptUtil3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil3.CheckedChanged
-        Dim index As Short = 3
-        OptUtil(index)
+        OptUtil(3)
     End Sub
 
     Private Sub OptUtil4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil4.CheckedChanged
-        Dim index As Short = 4
-        OptUtil(index)
+        OptUtil(4)
     End Sub
 
     Private Sub OptUtil5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil5.CheckedChanged
-        Dim index As Short = 5
-        OptUtil(index)
+        OptUtil(5)
     End Sub
 
     Private Sub OptUtil6_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil6.CheckedChanged
-        Dim index As Short = 6
-        OptUtil(index)
+        OptUtil(6)
     End Sub
 
     Private Sub OptUtil7_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil7.CheckedChanged
-        Dim index As Short = 7
-        OptUtil(index)
+        OptUtil(7)
     End Sub
 
     Private Sub OptUtil8_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptUtil8.CheckedChanged
-        Dim index As Short = 8
-        OptUtil(index)
+        OptUtil(8)
     End Sub
 
     Private Sub CbProp_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CbProp.SelectedIndexChanged
@@ -270,8 +260,6 @@ Friend Class DlgTapOff
         Dim elt, i, lastp, typ, typ2, ntyp2, p, p2 As Short
         Dim wMsg As Short
         Dim s As Object
-        Dim Ctr As String
-        Dim S_Renamed, S1, S2, Srisque As String
         Dim first As Boolean
 
         If index < 0 Then Exit Sub
@@ -287,8 +275,7 @@ Friend Class DlgTapOff
         If ((p And &H7E00S) = &H7800S) Then
             s = New Object() {1359, 1360, 1361, 1362, 1363, 1364}
             For i = 0 To 5
-                Ctr = GetMsg(s(i))
-                s(i) = Ctr
+                s(i) = GetMsg(s(i))
             Next i
         End If
 
@@ -308,14 +295,13 @@ Friend Class DlgTapOff
                         p2 = CShort(dims(elt, 1))
                         If p2 > 0 Then
                             ' The default is the first IP54 item past item 0, or IP42 under ITC,
-                            ' when CurrentRun(4) is 2. Otherwise item 0 is selected.
+                            ' when CurrentRun(4) is IP54. Otherwise item 0 is selected.
                             If ntyp2 = 0 And _
-                                ((CurrentRun(4) = 2S) And (p2 = 54 Or _
+                                ((CurrentRun(4) = IP54) And (p2 = 54 Or _
                                 (p2 = 42 And CurrentRun(1) = "ITC"))) Then
                                 ntyp2 = lastp
                             End If
-                            Ctr = "IP" & Format(p2, "0")
-                            CbTyp.Items(lastp) = Ctr
+                            CbTyp.Items(lastp) = "IP" & Format(p2, "0")
                         End If
                         ' Clearing bit 3 maps types 9 to 14 onto the same labels as 1 to 6. For
                         ' example, type 10 gives 2 - 1 = 1, which is "3L+PEN".
@@ -344,7 +330,7 @@ Friend Class DlgTapOff
 
         Dim elt, i, index2, q, r, p, n As Short
         Dim s As String
-        Dim S_Renamed, S1, S2, Srisque As String
+        Dim sLabel, S1, S2, ctlName As String
         Dim col, first As Boolean
         Dim ctl As System.Windows.Forms.RadioButton
 
@@ -379,8 +365,8 @@ Friend Class DlgTapOff
             col = False
             s = IIf((elt And &H7E00S) = &H5000S, "TxtRisk", "OptTapOff8")
             For i = 1 To 8
-                Srisque = "OptTapOff" + Format(i, "0")
-                ctl = CType(Frame4.Controls(Srisque), System.Windows.Forms.RadioButton)
+                ctlName = "OptTapOff" + Format(i, "0")
+                ctl = CType(Frame4.Controls(ctlName), System.Windows.Forms.RadioButton)
                 q = index + i
                 ' Stops at the end of dims or after the shifted KSB63EGX1 entry.
                 If q > ndims Or col Then first = False
@@ -388,14 +374,14 @@ Friend Class DlgTapOff
                     If VarType(dims(q, 0)) = VariantType.String Then
                         If (dims(index, 0) And &H7E00S) = &H5000S Then
                             Dim k, k2 As Short
-                            S_Renamed = ""
+                            sLabel = ""
                             S1 = CStr(dims(q, 3))
                             n = InStr(S1, "TYP")
                             If n > 0 Then
                                 n = CShort(Val(Mid(S1, n + 3)))
-                                S_Renamed = GetMsg(1343)
-                                Format1(S_Renamed, CStr(n))
-                                SubStr(S_Renamed, "", ":")
+                                sLabel = GetMsg(1343)
+                                Format1(sLabel, CStr(n))
+                                SubStr(sLabel, "", ":")
                             End If
                             n = InStr(S1, "ICC")
                             If n > 0 Then
@@ -419,34 +405,34 @@ Friend Class DlgTapOff
                                     End If
                                 End If
                                 SubStr(S2, "", ":")
-                                If Len(S_Renamed) > 0 Then S_Renamed = S_Renamed + ", "
-                                S_Renamed = S_Renamed + S2
+                                If Len(sLabel) > 0 Then sLabel = sLabel + ", "
+                                sLabel = sLabel + S2
                             End If
                             s = "TxtRisk"
                         Else
                             If dims(q, 0) = "KSB63EGX1" And i < 8 Then
                                 ctl.Visible = False
                                 i = i + 1
-                                Srisque = "OptTapOff" + Format(i, "0")
-                                ctl = CType(Frame4.Controls(Srisque), System.Windows.Forms.RadioButton)
+                                ctlName = "OptTapOff" + Format(i, "0")
+                                ctl = CType(Frame4.Controls(ctlName), System.Windows.Forms.RadioButton)
                                 ' From here on col stops the loop, so this shifted entry is always
                                 ' the last visible one.
                                 col = True
                             End If
                             n = dims(q, 2)
                             If n > 0 Then
-                                S_Renamed = Format(n, "0") & " A"
+                                sLabel = Format(n, "0") & " A"
                             Else
-                                S_Renamed = CStr(dims(q, 3))
+                                sLabel = CStr(dims(q, 3))
                                 ' Free text is kept only when it ends in " A".
-                                If Strings.Right(S_Renamed, 2) <> " A" Then
-                                    S_Renamed = ""
+                                If Strings.Right(sLabel, 2) <> " A" Then
+                                    sLabel = ""
                                 End If
                             End If
                             s = "OptTapOff8"
                         End If
-                        S_Renamed &= "  -  " + dims(q, 0)
-                        ctl.Text = S_Renamed
+                        sLabel &= "  -  " + dims(q, 0)
+                        ctl.Text = sLabel
                     Else
                         first = False
                     End If
@@ -468,55 +454,45 @@ Friend Class DlgTapOff
     End Sub
 
     Private Sub OptTapOff1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff1.CheckedChanged
-        Dim index As Short = 1
-        OptTapOff(index)
+        OptTapOff(1)
     End Sub
 
     Private Sub OptTapOff2_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff2.CheckedChanged
-        Dim index As Short = 2
-        OptTapOff(index)
+        OptTapOff(2)
     End Sub
 
     Private Sub OptTapOff3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff3.CheckedChanged
-        Dim index As Short = 3
-        OptTapOff(index)
+        OptTapOff(3)
     End Sub
 
     Private Sub OptTapOff4_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff4.CheckedChanged
-        Dim index As Short = 4
-        OptTapOff(index)
+        OptTapOff(4)
     End Sub
 
     Private Sub OptTapOff5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff5.CheckedChanged
-        Dim index As Short = 5
-        OptTapOff(index)
+        OptTapOff(5)
     End Sub
 
     Private Sub OptTapOff6_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff6.CheckedChanged
-        Dim index As Short = 6
-        OptTapOff(index)
+        OptTapOff(6)
     End Sub
 
     Private Sub OptTapOff7_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff7.CheckedChanged
-        Dim index As Short = 7
-        OptTapOff(index)
+        OptTapOff(7)
     End Sub
 
     Private Sub OptTapOff8_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OptTapOff8.CheckedChanged
-        Dim index As Short = 8
-        OptTapOff(index)
+        OptTapOff(8)
     End Sub
 
     Private Sub BtnOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BtnOK.Click
 
         Dim elt, i As Short
-        Dim idx As Boolean
-        Dim S, S_Renamed, S1, Srisque As String
+        Dim S, sRefs, S1 As String
         Dim ctl As System.Windows.Forms.RadioButton
 
-        idx = index < 0
         ' VerifEdts can keep the dialog open.
-        If idx Or Not VerifEdts(Me) Then Exit Sub
+        If index < 0 Or Not VerifEdts(Me) Then Exit Sub
 
         elt = CShort(dims(index, 0))
         For i = 1 To 8
@@ -563,17 +539,17 @@ Friend Class DlgTapOff
                 If S.IndexOf(" FP ") >= 0 Then
                     ' Keeps characters 1 to 5 and 8 to 10 of the name, with "63" between them and
                     ' "FP" after.
-                    S_Renamed = S_Renamed + "|" + Strings.Left(S1, 5) + "63" + Mid(S1, 8, 3) + "FP"
+                    sRefs = sRefs + "|" + Strings.Left(S1, 5) + "63" + Mid(S1, 8, 3) + "FP"
                 End If
             End If
         End If
-        ' An unset S_Renamed is Nothing, which equals "" here, so no reference triple is added.
-        If S_Renamed <> "" Then
+        ' An unset sRefs is Nothing, which equals "" here, so no reference triple is added.
+        If sRefs <> "" Then
             i = UBound(DlgVar)
             ' Adds three slots, and the third stays Nothing.
             ReDim Preserve DlgVar(i + 3)
             DlgVar(i + 1) = 223S
-            DlgVar(i + 2) = "/Refs=" + S_Renamed
+            DlgVar(i + 2) = "/Refs=" + sRefs
         End If
 
         DlgRet = 1

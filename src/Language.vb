@@ -16,7 +16,7 @@ Module Language
     Public Sub LoadLanguage(ByRef code As Short)
 
         Dim file, fname As String
-        Dim I, J, lng As Short
+        Dim I, J, msgNum As Short
         Dim mnu As AcadPopupMenu
         Dim Toolbars As AcadToolbars
         Dim Toolbar As AcadToolbar
@@ -44,10 +44,10 @@ Module Language
             ' "Open" under number 123. A non-numeric key becomes 0.
             J = InStr(1, Left(fname, 6), "=")
             If J > 1 Then
-                lng = Val(Left(fname, J - 1))
+                msgNum = Val(Left(fname, J - 1))
                 ' Only the first NBMSG (700) valid lines are kept, so slot NBMSG is never filled.
-                If lng >= 0 And I < NBMSG Then
-                    numMessages(I) = lng
+                If msgNum >= 0 And I < NBMSG Then
+                    numMessages(I) = msgNum
                     Messages(I) = Mid(fname, J + 1)
                     I = I + 1
                 End If
@@ -111,7 +111,7 @@ Module Language
 
         Dim num As Short
         Dim amnu As AcadPopupMenuItem
-        Dim fname, fname1 As String
+        Dim fname, macro As String
 
         For Each amnu In popup
             num = -1
@@ -124,9 +124,9 @@ Module Language
                     num = Val(Mid(fname, 4))
                     If num > 999 Then num = 999 'no more than 3 digits
                     ' The macro is read before the tag change and written back afterwards.
-                    fname1 = amnu.Macro
+                    macro = amnu.Macro
                     amnu.TagString = amnu.TagString & "_MSG" & Format(num, "00000")
-                    If fname1 <> "" Then amnu.Macro = fname1
+                    If macro <> "" Then amnu.Macro = macro
                 End If
             Else
                 num = Val(Mid(fname, 5))
@@ -147,16 +147,16 @@ Module Language
     Public Sub TranslateToolbar(ByRef tb As AcadToolbar)
 
         Dim tbi As AcadToolbarItem
-        Dim num, num2 As Short
-        Dim fname, fname1 As String
+        Dim num, tbNum As Short
+        Dim fname, macro As String
 
-        num2 = 0
+        tbNum = 0
         fname = tb.Name
         If Left(fname, 3) = "MSG" Then
-            num2 = Val(Mid(fname, 4))
+            tbNum = Val(Mid(fname, 4))
             ' The toolbar number is capped at 2 digits for the suffix. For example, "_MSG03012"
             ' means toolbar 03, item 012.
-            If num2 > 99 Then num2 = 99
+            If tbNum > 99 Then tbNum = 99
         End If
 
         For Each tbi In tb
@@ -167,14 +167,14 @@ Module Language
                 If Left(fname, 3) = "MSG" Then
                     num = Val(Mid(fname, 4))
                     If num > 999 Then num = 999 'no more than 3 digits
-                    fname1 = tbi.Macro
-                    tbi.TagString = tbi.TagString & "_MSG" & Format(num2, "00") & Format(num, "000")
-                    If fname1 <> "" Then tbi.Macro = fname1
+                    macro = tbi.Macro
+                    tbi.TagString = tbi.TagString & "_MSG" & Format(tbNum, "00") & Format(num, "000")
+                    If macro <> "" Then tbi.Macro = macro
                 End If
             Else
                 ' A renamed toolbar no longer starts with "MSG", so its number is taken from an
                 ' item's tag.
-                If num2 = 0 Then num2 = Val(Mid(fname, 5, 2))
+                If tbNum = 0 Then tbNum = Val(Mid(fname, 5, 2))
                 num = Val(Mid(fname, 7))
             End If
             If num >= 0 Then
@@ -193,10 +193,10 @@ Module Language
             End If
         Next
 
-        ' A num2 of 0 leaves the toolbar title unchanged.
-        If num2 > 0 Then
-            fname = GetMsg(num2)
-            If fname = "" Then fname = " MSG" & Format(num2, "00")
+        ' A tbNum of 0 leaves the toolbar title unchanged.
+        If tbNum > 0 Then
+            fname = GetMsg(tbNum)
+            If fname = "" Then fname = " MSG" & Format(tbNum, "00")
             If tb.Name <> fname Then tb.Name = fname
         End If
 

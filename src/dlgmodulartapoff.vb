@@ -129,13 +129,13 @@ Friend Class DlgModularTapOff
     ''' Value of the first selected choice, or "" when nothing is selected or the name is unknown.
     ''' </summary>
     Private Function GetProp(ByVal propname As String) As String
-        Dim props As Object = FindProp(propname)
+        Dim prop As Object = FindProp(propname)
         Dim m As Short
 
-        If props IsNot Nothing Then
-            For m = 3 To UBound(props) Step 3
-                If props(m + 2) > 0 Then
-                    GetProp = props(m)
+        If prop IsNot Nothing Then
+            For m = 3 To UBound(prop) Step 3
+                If prop(m + 2) > 0 Then
+                    GetProp = prop(m)
                     Exit Function
                 End If
             Next
@@ -151,10 +151,10 @@ Friend Class DlgModularTapOff
     ''' unknown name.
     ''' </summary>
     Private Function SetProp(ByVal propname As String, ByVal value As String, Optional ByVal v As Short = 1) As Boolean
-        Dim props As Object = FindProp(propname)
+        Dim prop As Object = FindProp(propname)
         Dim m, new_v, min_free, max_free, min_v As Short
 
-        If props Is Nothing Then
+        If prop Is Nothing Then
             Return False
         End If
 
@@ -172,13 +172,13 @@ Friend Class DlgModularTapOff
 
         ' An editable property has a single choice, so the entered text becomes its value and the
         ' loop then selects it.
-        If v = 1 And props(4) = "!Edit!" Then
-            props(3) = value
+        If v = 1 And prop(4) = "!Edit!" Then
+            prop(3) = value
         End If
 
-        For m = 3 To UBound(props) Step 3
-            new_v = props(m + 2)
-            If props(m) = value Then
+        For m = 3 To UBound(prop) Step 3
+            new_v = prop(m + 2)
+            If prop(m) = value Then
                 If v > 1 Then
                     If new_v < 0 Then
                         new_v = 0
@@ -189,7 +189,7 @@ Friend Class DlgModularTapOff
             ElseIf v = 1 And new_v = 1 Then
                 new_v = 0
             End If
-            props(m + 2) = new_v
+            prop(m + 2) = new_v
             If new_v = 0 Then
                 If min_free < 0 Then
                     min_free = m
@@ -202,10 +202,10 @@ Friend Class DlgModularTapOff
 
         If min_v < 0 Then
             If value = "<" And min_free >= 0 Then
-                props(min_free + 2) = 1
+                prop(min_free + 2) = 1
             End If
             If value = ">" And max_free >= 0 Then
-                props(max_free + 2) = 1
+                prop(max_free + 2) = 1
             End If
         End If
         Return True
@@ -493,7 +493,7 @@ Friend Class DlgModularTapOff
     ''' the slot is unbound. Only hidden choices are left out of the list.
     ''' </summary>
     Private Function UpdateCombo(ByVal ncb As Short, Optional ByVal propname As String = "") As String
-        Dim props As Object, m As Short
+        Dim prop As Object, m As Short
         Dim start As Boolean
         Dim lb As Label, edt As TextBox, cb As ComboBox
         Dim key As String
@@ -515,19 +515,19 @@ Friend Class DlgModularTapOff
         If propname = "" Then
             propname = cb.Tag
         End If
-        props = FindProp(propname)
-        If props IsNot Nothing Then
-            cb.Tag = props(0)
+        prop = FindProp(propname)
+        If prop IsNot Nothing Then
+            cb.Tag = prop(0)
         Else
             cb.Tag = ""
         End If
 
-        done = (props IsNot Nothing)
+        done = (prop IsNot Nothing)
 
         If lb IsNot Nothing Then
             lb.Visible = done
             If done Then
-                lb.Text = props(1)
+                lb.Text = prop(1)
             Else
                 lb.Text = ""
             End If
@@ -535,14 +535,14 @@ Friend Class DlgModularTapOff
 
         If edt IsNot Nothing Then
             If done Then
-                If props(4) = "!Edit!" Then
+                If prop(4) = "!Edit!" Then
                     done = False
                     start = True
                 End If
             End If
 
             If start Then
-                key = props(3)
+                key = prop(3)
             Else
                 key = ""
             End If
@@ -557,11 +557,11 @@ Friend Class DlgModularTapOff
                 If cb.Tag = "A" Then
                     suffix = " (18 ≤ A ≤ " & Format(n - 40, "0") & ")"
                 ElseIf cb.Tag = "B" Then
-                    suffix = " (46 ≤ B ≤ " & Format(130, "0") & ")"
+                    suffix = " (46 ≤ B ≤ 130)"
                 ElseIf cb.Tag = "C" Then
                     suffix = " (20 ≤ C ≤ " & Format(n - 20, "0") & "-A)"
                 ElseIf cb.Tag = "D" Then
-                    suffix = " (20 ≤ D ≤ " & Format(150, "0") & "-B)"
+                    suffix = " (20 ≤ D ≤ 150-B)"
                 End If
                 lb.Text += suffix
                 ' An editable slot returns the typed value and keeps its combo hidden.
@@ -575,20 +575,20 @@ Friend Class DlgModularTapOff
             Frame2.Text = ""
         End If
         If done Then
-            For m = 3 To UBound(props) Step 3
+            For m = 3 To UBound(prop) Step 3
 
-                If props(m + 2) >= 0 Then
-                    cb.Items.Add(props(m + 1))
-                    SetItemData(cb, props(m))
+                If prop(m + 2) >= 0 Then
+                    cb.Items.Add(prop(m + 1))
+                    SetItemData(cb, prop(m))
 
-                    If props(m + 2) > 0 Then
+                    If prop(m + 2) > 0 Then
                         ' Keeps the handler from treating this selection in code as a user change.
                         bRecurs = True
                         cb.SelectedIndex = cb.Items.Count - 1
                         bRecurs = False
 
                         If propname = "Config" Then
-                            Frame2.Text = props(m + 1)
+                            Frame2.Text = prop(m + 1)
                         End If
                     End If
 
@@ -634,7 +634,7 @@ Friend Class DlgModularTapOff
     Private Sub EdtProp_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EdtProp5.Leave, EdtProp6.Leave, EdtProp7.Leave, EdtProp8.Leave
         Dim edt As TextBox
         Dim cb As ComboBox
-        Dim props As Object
+        Dim prop As Object
         Dim n As Integer
         Dim s As String
 
@@ -646,9 +646,9 @@ Friend Class DlgModularTapOff
         ' Text boxes pair with combos by name, EdtProp5 with CbProp5, and the combo Tag names the
         ' property.
         cb = Frame2.Controls(edt.Name.Replace("Edt", "Cb"))
-        props = FindProp(cb.Tag)
-        If props IsNot Nothing Then
-            If props(4) = "!Edit!" Then
+        prop = FindProp(cb.Tag)
+        If prop IsNot Nothing Then
+            If prop(4) = "!Edit!" Then
                 ' Zero, negative or non-numeric entries are stored as "".
                 n = Val(edt.Text)
                 If n > 0 Then
@@ -656,7 +656,7 @@ Friend Class DlgModularTapOff
                 Else
                     s = ""
                 End If
-                props(3) = s
+                prop(3) = s
                 edt.Text = s
                 UpdateDisplay()
             End If
@@ -691,11 +691,11 @@ Private Sub UpdateDisplay()
     End If
 
     nbplates = 0
-        Dim props As Object = FindProp("Config")
+        Dim prop As Object = FindProp("Config")
 
-        If props IsNot Nothing Then
-        For v = 3 To UBound(props) Step 3
-            If props(v + 2) >= 0 Then
+        If prop IsNot Nothing Then
+        For v = 3 To UBound(prop) Step 3
+            If prop(v + 2) >= 0 Then
                 config = configs((v \ 3))
                 If config Is Nothing = False Then
                     pkey = GetPropConfig("PlateType", config)
@@ -770,13 +770,13 @@ End Sub
         Dim key As String
         Dim n As Integer
         Dim len1, p, m As Integer
-        Dim props As Object = FindProp("Config")
+        Dim prop As Object = FindProp("Config")
 
         If bSave Then
             key = GetPropConfig("Config", txtConfig)
             If Len(key) > 0 Then
-                For n = 3 To UBound(props) Step 3
-                    If props(n) = key Then
+                For n = 3 To UBound(prop) Step 3
+                    If prop(n) = key Then
                         configs(n \ 3) = txtConfig
                         Exit For
                     End If
@@ -797,8 +797,8 @@ End Sub
                 SetProp("PlateType", "none")
             End If
 
-            For n = 3 To UBound(props) Step 3
-                If props(n) = key Then
+            For n = 3 To UBound(prop) Step 3
+                If prop(n) = key Then
                     If configs(n \ 3) Is Nothing = False Then
                         txtConfig = configs(n \ 3)
                     End If
@@ -886,14 +886,14 @@ End Sub
 
     Private Sub BtnOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BtnOK.Click
         Dim nbsockets As Short
-        Dim nbcutouts As Short
+        Dim nbbreakers As Short
         Dim nframe As Short
         Dim framew As String
         Dim frameh As String
         Dim filename As String
         Dim v As Short
         Dim n As Short
-        Dim props As Object
+        Dim prop As Object
 
         nframe = 0
         filename = ""
@@ -931,13 +931,13 @@ End Sub
         Dim config As String
         Dim desc As String
 
-        nbcutouts = 0
+        nbbreakers = 0
         nbsockets = 0
         config = ""
 
-        props = FindProp("Config")
-        For v = 3 To UBound(props) Step 3
-            If props(v + 2) >= 0 And configs(v \ 3) Is Nothing = False Then
+        prop = FindProp("Config")
+        For v = 3 To UBound(prop) Step 3
+            If prop(v + 2) >= 0 And configs(v \ 3) Is Nothing = False Then
                 ' Stored strings hold the frame values from when they were saved, so the current
                 ' ones are written in before joining with "|".
                 frameh = SetPropConfig("FrameW", GetProp("FrameW"), configs(v \ 3))
@@ -947,12 +947,12 @@ End Sub
 
                 pkey = GetPropConfig("PlateType", frameh)
                 If pkey = "breaker" Then
-                    If nbcutouts = 0 Then
-                        nbcutouts = 1
+                    If nbbreakers = 0 Then
+                        nbbreakers = 1
                     End If
                     desc = GetPropConfig("BreakerType", frameh)
                     If desc = "nsxm" Then
-                        nbcutouts = 2
+                        nbbreakers = 2
                     End If
                 End If
                 If pkey = "sockets" Then
@@ -969,8 +969,8 @@ End Sub
 
         ' At least one breaker plate and one sockets plate are required, and an nsxm breaker needs
         ' a 40 or 50 socket. The messages follow that order.
-        If nbcutouts = 0 Or nbsockets = 0 Or (nbcutouts = 2 And nbsockets <> 2) Then
-            If nbcutouts = 0 Then
+        If nbbreakers = 0 Or nbsockets = 0 Or (nbbreakers = 2 And nbsockets <> 2) Then
+            If nbbreakers = 0 Then
                 n = 2349
             ElseIf nbsockets = 0 Then
                 n = 2350
