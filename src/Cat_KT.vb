@@ -1077,47 +1077,29 @@ Module Cat_KT
     ''' dbl 1 the snap is placed 188 lower and the UCS shifted back. dbl 2 adds no snap.
     ''' </summary>
     Public Sub KT_Begin3D(ByRef retract As Short, ByRef height As Short, ByRef begin As Boolean, ByVal dbl As Integer)
-        Dim pos As Object, pos_t As Object, pos_u As Object, ent As AcadBlockReference, file As String
+        Dim ent As AcadBlockReference
         If dbl = 0 Or dbl = 1 Then 'rebouclage conducteurs
             If dbl = 1 Then
-                file = "TRANSZ"
-                pos = -188
-                pos_t = Nothing
-                pos_u = Nothing
-                UCS(file, pos, pos_t, pos_u)
+                UCS("TRANSZ", -188)
             End If
             If begin Then
-                file = "devsnap1"
-                Insert(file, GaltaZo.PT000, 50, 180)
+                Insert("devsnap1", GaltaZo.PT000, 50, 180)
             Else
-                file = "devsnap2"
-                Insert(file, GaltaZo.PT000, 50, 180)
+                Insert("devsnap2", GaltaZo.PT000, 50, 180)
             End If
             If dbl = 1 Then
-                file = "TRANSZ"
-                pos_u = 188
-                pos_t = Nothing
-                pos = Nothing
-                UCS(file, pos_u, pos_t, pos)
+                UCS("TRANSZ", 188)
             End If
         End If
-        file = "KT_joint"
-        ent = Insert(file, GaltaZo.PT000, 1, 0)
+        ent = Insert("KT_joint", GaltaZo.PT000, 1, 0)
         ExplodeStretch(ent, True, True, "0")
-        file = "KT_ending"
-        ent = Insert(file, GaltaZo.PT000, 1, 0)
+        ent = Insert("KT_ending", GaltaZo.PT000, 1, 0)
         ExplodeStretch(ent, True, False, "0")
 
-        ' retract and height are read from KVar and KVar2 after the two inserts. retract is then
-        ' re-read from pos after the UCS shift.
+        ' retract and height are read from KVar and KVar2 after the two inserts.
         retract = KVar
         height = KVar2(1)
-        file = "TRANSX"
-        pos = retract
-        pos_t = Nothing
-        pos_u = Nothing
-        UCS(file, pos, pos_t, pos_u)
-        retract = pos
+        UCS("TRANSX", retract)
     End Sub
 
     ''' <summary>
@@ -1125,29 +1107,18 @@ Module Cat_KT
     ''' added for dbl 0 or 1, placed 188 lower for dbl 1.
     ''' </summary>
     Public Sub KT_End3D(ByVal dbl As Integer)
-        Dim ent As AcadBlockReference, file As String, pos As Object, pos_t As Object, pos_u As Object
-        file = "KT_ending"
-        ent = Insert(file, GaltaZo.PT000, 1, 180)
+        Dim ent As AcadBlockReference
+        ent = Insert("KT_ending", GaltaZo.PT000, 1, 180)
         ExplodeStretch(ent, True, True, "0")
-        file = "KT_joint"
-        ent = Insert(file, GaltaZo.PT000, 1, 180)
+        ent = Insert("KT_joint", GaltaZo.PT000, 1, 180)
         ExplodeStretch(ent, True, True, "0")
         If dbl = 0 Or dbl = 1 Then 'rebouclage conducteurs
             If dbl = 1 Then
-                file = "TRANSZ"
-                pos = -188
-                pos_t = Nothing
-                pos_u = Nothing
-                UCS(file, pos, pos_t, pos_u)
+                UCS("TRANSZ", -188)
             End If
-            file = "devsnap2"
-            Insert(file, GaltaZo.PT000, 50, 0)
+            Insert("devsnap2", GaltaZo.PT000, 50, 0)
             If dbl = 1 Then
-                file = "TRANSZ"
-                pos_u = 188
-                pos_t = Nothing
-                pos = Nothing
-                UCS(file, pos_u, pos_t, pos)
+                UCS("TRANSZ", 188)
             End If
         End If
     End Sub
@@ -1504,7 +1475,7 @@ Module Cat_KT
 
     ''' <summary>
     ''' Corrects the leg parameters 200, 201 and 202 of the &amp;H400, &amp;H2A00, &amp;H2E00 and
-    ''' &amp;H3000 codes for a layer shifted by ajust along Z. The two values of each dout pair get
+    ''' &amp;H3000 codes for a layer shifted by ajust along Z. The two values of each variant pair get
     ''' opposite signs; all other codes are left untouched.
     ''' </summary>
     Private Sub KT_ajust_L123(ByRef params As Object, ajust As Short)

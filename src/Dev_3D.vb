@@ -287,7 +287,7 @@ Module Dev_3D
     ' The table (index in Tables) holding a live row of code: that code at the run's rating when
     ' exact, else any code of its section; tb and i give the row. -1 when none.
     Private Function FindRow(ByVal code As Integer, ByVal exact As Boolean, ByRef tb As Object, ByRef i As Integer) As Integer
-        Dim k1 As Object = KVar, k2 As Object = KVar2, k As Integer, c As Integer, col As Integer, r As Integer = CurrentRun(2)
+        Dim k1 As Object = KVar, k2 As Object = KVar2, k As Integer, c As Integer, col As Integer, rating As Integer = CurrentRun(2)
         FindRow = -1
         For k = 0 To 4
             KVar = CurrentRun(2) : KVar2 = CurrentRun(3)
@@ -300,7 +300,7 @@ Module Dev_3D
                         c = tb(i + col)
                         If exact Then
                             ' Accessory rows hold a rating range (0: no limit).
-                            If c = code AndAlso (k < 4 OrElse (tb(i + 6) = 0 Or r >= tb(i + 6)) And (tb(i + 7) = 0 Or r <= tb(i + 7))) Then FindRow = k : Exit For
+                            If c = code AndAlso (k < 4 OrElse (tb(i + 6) = 0 Or rating >= tb(i + 6)) And (tb(i + 7) = 0 Or rating <= tb(i + 7))) Then FindRow = k : Exit For
                         ElseIf c >= 0 And (c And &H7E00) = (code And &H7E00) Then
                             FindRow = k : Exit For
                         End If
