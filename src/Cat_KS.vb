@@ -1954,10 +1954,10 @@ EndString:
         Dim leg As Short
         prefix = Mid(Lb, 1, 3) 'KSA
         If Mid(Lb, 4, 4) = "1000" Then famPos = 8 Else famPos = 7
-        ' Splits a reference into family letters (family) and the two following characters (lenCode). famPos is
+        ' Splits a reference into its family and the two characters after it (lenCode). famPos is
         ' the first letter after the rating: 7, or 8 for the four-digit rating 1000. A digit at
         ' famPos+2 means a two-letter family, anything else (Val gives 0) a three-letter one. Example:
-        ' "KSA400ED430" gives family "ED", lenCode "30"; "KSA400DLC40" gives family "DLC", lenCode "0".
+        ' "KSA400ED430" gives family "ED", lenCode "30"; "KSA400DLC40" gives "DLC", "0".
         If Val(Mid(Lb, famPos + 2, 1)) > 0 Then I2 = famPos + 3 Else I2 = famPos + 4
         family = Mid(Lb, famPos, I2 - famPos - 1) : lenCode = Mid(Lb, I2, 2)
 
